@@ -1,0 +1,19 @@
+''' <summary>
+''' Lets callers catch deadlocks separately from other DataAccessLayerException failures.
+''' </summary>
+Public Class DataAccessLayerDeadLockException
+    Inherits DataAccessLayerException
+
+    Public Sub New()
+        MyBase.New
+    End Sub
+
+    Public Sub New(ByVal message As String)
+        MyBase.New(message)
+    End Sub
+
+    Public Sub New(ByVal message As String, ByVal innerException As Exception)
+        MyBase.New(message, innerException)
+    End Sub
+
+End Class
