@@ -139,7 +139,7 @@ Public NotInheritable Class Constants
     Public Shared Function GetEnumDescription(ByVal enumeration As Object) As String
         'Returns the description of the Enumeration when it can be found.
         Try
-            Dim desc() As ComponentModel.DescriptionAttribute = CType(enumeration.GetType().GetField(enumeration.ToString()).GetCustomAttributes(GetType(ComponentModel.DescriptionAttribute), False), ComponentModel.DescriptionAttribute())
+            Dim desc() As System.ComponentModel.DescriptionAttribute = CType(enumeration.GetType().GetField(enumeration.ToString()).GetCustomAttributes(GetType(System.ComponentModel.DescriptionAttribute), False), System.ComponentModel.DescriptionAttribute())
             If desc IsNot Nothing AndAlso desc.Length > 0 Then
                 Return desc(0).Description
             Else

@@ -1,6 +1,8 @@
 Imports System.ComponentModel
 Imports System.IO
 Imports System.IO.Ports
+Imports System.Reflection
+Imports System.Threading
 
 ''' <summary>
 ''' SerialPort that holds on to its BaseStream while open and releases it in Dispose.
@@ -10,6 +12,18 @@ Public NotInheritable Class TELSAVIASerialPort
 
     Private _SerialStream As Stream
     Private _disposedValue As Boolean
+    Private _openCount As Integer
+
+    ''' <summary>
+    ''' Raised from a background thread while the port is open and data is waiting, since Mono
+    ''' never raises SerialPort.DataReceived itself.
+    ''' </summary>
+    Public Shadows Event DataReceived As SerialDataReceivedEventHandler
+
+    ''' <summary>
+    ''' Raised, as a change of the carrier detect line, when the device behind the open port is gone.
+    ''' </summary>
+    Public Shadows Event PinChanged As SerialPinChangedEventHandler
 
     Public Sub New(container As IContainer)
         MyBase.New(container)
@@ -52,7 +66,33 @@ Public NotInheritable Class TELSAVIASerialPort
         _SerialStream = BaseStream
         ' Keeps the stream's finalizer from running while it is held; Dispose re-registers it.
         GC.SuppressFinalize(_SerialStream)
+        _openCount += 1
+        Dim watcher As New Thread(AddressOf WatchForData) With {.IsBackground = True}
+        watcher.Start(_openCount)
     End Sub
+
+    ''' <summary>
+    ''' Ends when the port closes or is opened again, which starts a watcher of its own.
+    ''' </summary>
+    Private Sub WatchForData(openCount As Object)
+        Try
+            While IsOpen AndAlso CInt(openCount) = _openCount
+                If BytesToRead > 0 Then RaiseEvent DataReceived(Me, CType(NewEventArgs(GetType(SerialDataReceivedEventArgs), SerialData.Chars), SerialDataReceivedEventArgs))
+                Thread.Sleep(10)
+            End While
+        Catch ex As IOException
+            RaiseEvent PinChanged(Me, CType(NewEventArgs(GetType(SerialPinChangedEventArgs), SerialPinChange.CDChanged), SerialPinChangedEventArgs))
+        Catch ex As InvalidOperationException
+            ' The port closed between the check and the read.
+        End Try
+    End Sub
+
+    ''' <summary>
+    ''' The constructors of the serial port's event arguments are not public.
+    ''' </summary>
+    Private Shared Function NewEventArgs(type As Type, value As Object) As Object
+        Return Activator.CreateInstance(type, BindingFlags.NonPublic Or BindingFlags.Instance, Nothing, New Object() {value}, Nothing)
+    End Function
 
     ''' <summary>
     ''' Each step has its own Try so one failure never stops the later cleanup. Repeat calls do

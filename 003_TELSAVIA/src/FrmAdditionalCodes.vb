@@ -31,7 +31,7 @@ Public NotInheritable Class FrmAdditionalCodes
                         e.Cancel = True
                     End If
                 Case DialogResult.No
-                    CodeLists.CancelChanges(Constants.ListUsage.TableFormules)
+                    CodeLists.CancelChanges(Constants.ListUsage.Additional)
                 Case Else
                     e.Cancel = True
             End Select
@@ -152,7 +152,7 @@ Public NotInheritable Class FrmAdditionalCodes
                 End If
             Next
 
-            CodeLists.SaveChanges(Constants.ListUsage.TableFormules, _schoolID)
+            CodeLists.SaveChanges(Constants.ListUsage.Additional, _schoolID)
             GridViewHelper.UnhighlightFocusedRow(GridView1)
         Catch ex As Exception
             Cursor = Cursors.Default

@@ -205,7 +205,7 @@ Public NotInheritable Class FrmOptions
                 ' An open port is reused, and an opening attempt is made only when it is closed.
                 If _comHelper.IsTELSAVIAPortOpen OrElse _comHelper.OpenTELSAVIAPort Then
                     _settings.SerialNumber =
-                        _comHelper.TransmitToTELSAVIA(_comHelper.TcSerialNumber, Constants.TransmitUsage.GetSet, True)
+                        _comHelper.TransmitToTELSAVIA(_comHelper.TcSerialNumber, Constants.TransmitUsage.SerialNumber, True)
                     If _settings.SerialNumber Is "timedout" Then
                         MessageBox.Show(
                                 $"Unable to communicate with the TELSAVIA on: {_comHelper.ComPort} {Environment.NewLine}Please Verify Connections from the Computer to the TELSAVIA.{Environment.NewLine}If Problems Persist Please contact Zalnevel Technical Support" & ControlChars.NewLine & "(555) 010-0142")

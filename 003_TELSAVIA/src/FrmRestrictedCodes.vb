@@ -24,7 +24,7 @@ Public NotInheritable Class FrmRestrictedCodes
                     SaveEverything()
                 Case System.Windows.Forms.DialogResult.No
                     ' Choosing No discards the pending edits held in the shared code list.
-                    CodeLists.CancelChanges(Constants.ListUsage.RestrictCodes)
+                    CodeLists.CancelChanges(Constants.ListUsage.Restricted)
                 Case Else
                     e.Cancel = True
             End Select
@@ -136,7 +136,7 @@ Public NotInheritable Class FrmRestrictedCodes
         Try
             Me.Cursor = Cursors.WaitCursor
 
-            CodeLists.SaveChanges(Constants.ListUsage.RestrictCodes, _schoolID)
+            CodeLists.SaveChanges(Constants.ListUsage.Restricted, _schoolID)
 
         Catch ex As Exception
             Me.Cursor = Cursors.Default

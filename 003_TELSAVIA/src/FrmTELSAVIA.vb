@@ -208,33 +208,33 @@ Public NotInheritable Class FrmTELSAVIA
         ' Any unknown stored value is shown as Do Not Import. The setting itself changes only if
         ' the user then picks a radio button.
         Select Case _settings.Accounts
-            Case ImportType.VHA
+            Case ImportType.IncludeHidden
                 RdgFDVHA.Checked = True
-            Case ImportType.VAO
+            Case ImportType.VisibleOnly
                 RdgFDVAO.Checked = True
-            Case ImportType.DNI
+            Case ImportType.DoNotImport
                 RdgFDDNI.Checked = True
             Case Else
                 RdgFDDNI.Checked = True
         End Select
 
         Select Case _settings.Employees
-            Case ImportType.VHA
+            Case ImportType.IncludeHidden
                 RdgEDVHA.Checked = True
-            Case ImportType.VAO
+            Case ImportType.VisibleOnly
                 RdgEDVAO.Checked = True
-            Case ImportType.DNI
+            Case ImportType.DoNotImport
                 RdgEDDNI.Checked = True
             Case Else
                 RdgEDDNI.Checked = True
         End Select
 
         Select Case _settings.Vendors
-            Case ImportType.VHA
+            Case ImportType.IncludeHidden
                 RdgELVHA.Checked = True
-            Case ImportType.VAO
+            Case ImportType.VisibleOnly
                 RdgELVAO.Checked = True
-            Case ImportType.DNI
+            Case ImportType.DoNotImport
                 RdgELDNI.Checked = True
             Case Else
                 RdgELDNI.Checked = True
@@ -364,11 +364,11 @@ Public NotInheritable Class FrmTELSAVIA
             Exit Sub
         End If
         If RdgFDVHA.Checked Then
-            _settings.Accounts = ImportType.VHA
+            _settings.Accounts = ImportType.IncludeHidden
         ElseIf RdgFDVAO.Checked Then
-            _settings.Accounts = ImportType.VAO
+            _settings.Accounts = ImportType.VisibleOnly
         Else
-            _settings.Accounts = ImportType.DNI
+            _settings.Accounts = ImportType.DoNotImport
         End If
     End Sub
 
@@ -377,11 +377,11 @@ Public NotInheritable Class FrmTELSAVIA
             Exit Sub
         End If
         If RdgEDVHA.Checked Then
-            _settings.Employees = ImportType.VHA
+            _settings.Employees = ImportType.IncludeHidden
         ElseIf RdgEDVAO.Checked Then
-            _settings.Employees = ImportType.VAO
+            _settings.Employees = ImportType.VisibleOnly
         Else
-            _settings.Employees = ImportType.DNI
+            _settings.Employees = ImportType.DoNotImport
         End If
     End Sub
 
@@ -390,11 +390,11 @@ Public NotInheritable Class FrmTELSAVIA
             Exit Sub
         End If
         If RdgELVHA.Checked Then
-            _settings.Vendors = ImportType.VHA
+            _settings.Vendors = ImportType.IncludeHidden
         ElseIf RdgELVAO.Checked Then
-            _settings.Vendors = ImportType.VAO
+            _settings.Vendors = ImportType.VisibleOnly
         Else
-            _settings.Vendors = ImportType.DNI
+            _settings.Vendors = ImportType.DoNotImport
         End If
     End Sub
 
@@ -402,10 +402,10 @@ Public NotInheritable Class FrmTELSAVIA
         If isCommPortSelected() Then
             If (File.Exists(My.Application.Info.DirectoryPath & "\TELSAVIAMonitor.exe")) Then
                 Dim processStartInfo As ProcessStartInfo = New ProcessStartInfo
-                processStartInfo.FileName = My.Application.Info.DirectoryPath & "\TELSAVIAMonitor.exe"
+                processStartInfo.FileName = Path.Combine(My.Application.Info.DirectoryPath, "TELSAVIAMonitor.exe")
                 ' The serial port and the encrypted key are passed as two space-separated
                 ' arguments.
-                processStartInfo.Arguments = $"{_settings.SerialPort} {SimpleEncrypt("MONITOR_KEY_PLACEHOLDER")}"
+                processStartInfo.Arguments = $"{_settings.SerialPort} {SimpleEncrypt("2y75Pe6GNN")}"
                 processStartInfo.WindowStyle = ProcessWindowStyle.Normal
                 processStartInfo.UseShellExecute = True
                 processStartInfo.ErrorDialog = True

@@ -91,15 +91,15 @@ Public NotInheritable Class FrmTransmit
             IncrementProgressBar()
 
             '** Model ID Number **
-            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcModelIDNumber, Constants.TransmitUsage.ModelId, True)
+            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcModelIDNumber, Constants.TransmitUsage.ModelIDNumber, True)
             If (message.Length > 0) Then UpdateStatus("-- Model ID Number: " + message, True)
             IncrementProgressBar()
 
             '** Number of Codes **
-            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.GetTheNumberofCodes, True)
+            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.NumberofCodes, True)
             ' The count query is sent twice. The first reply is displayed and the second is stored
             ' in NumberOfCodes.
-            _settings.NumberOfCodes = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.GetTheNumberofCodes, True)
+            _settings.NumberOfCodes = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.NumberofCodes, True)
             If (message.Length > 0) Then UpdateStatus("-- Number of Codes: " + message, True)
             IncrementProgressBar()
 
@@ -168,15 +168,15 @@ Public NotInheritable Class FrmTransmit
             IncrementProgressBar()
 
             '** Model ID Number **
-            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcModelIDNumber, Constants.TransmitUsage.ModelId, True)
+            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcModelIDNumber, Constants.TransmitUsage.ModelIDNumber, True)
             If (message.Length > 0) Then UpdateStatus("-- Model ID Number: " + message, True)
             IncrementProgressBar()
 
             '** Number of Codes **
-            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.GetTheNumberofCodes, True)
+            message = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.NumberofCodes, True)
             ' The count query is sent twice. The first reply is displayed and the second is stored
             ' in NumberOfCodes.
-            _settings.NumberOfCodes = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.GetTheNumberofCodes, True)
+            _settings.NumberOfCodes = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.NumberofCodes, True)
             If (message.Length > 0) Then UpdateStatus("-- Number of Codes: " + message, True)
             IncrementProgressBar()
 
@@ -275,7 +275,7 @@ Public NotInheritable Class FrmTransmit
             UpdateStatus($"Unable to open the Comport: {_comHelp.ComPort}", True)
             ComHelper.WriteToLogFile($"Unable to open the Comport: {_comHelp.ComPort}")
         End If
-        _settings.SerialNumber = _comHelp.TransmitToTELSAVIA(_comHelp.TcSerialNumber, Constants.TransmitUsage.Inquiry, True)
+        _settings.SerialNumber = _comHelp.TransmitToTELSAVIA(_comHelp.TcSerialNumber, Constants.TransmitUsage.SerialNumber, True)
     End Sub
 
 
@@ -533,7 +533,7 @@ Public NotInheritable Class FrmTransmit
                 ' "failed" and "timedout" count as failure; any other reply, including an empty
                 ' one, is taken as success. A Return here still runs this Finally (its progress
                 ' step) and the outer Finally, which closes the port and re-enables the buttons.
-                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcLengthCodeList, Constants.TransmitUsage.TcLengthCodeList, True)
+                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcLengthCodeList, Constants.TransmitUsage.LengthCodeList, True)
                 If message.Equals("failed") OrElse message.Equals("timedout") Then
                     UpdateStatus("Failed transmitting TcLengthCodeList to Keyless Entry System.", 1)
                     UpdateStatus("Please check COM and connections between the Computer and Relay.", 1)
@@ -549,7 +549,7 @@ Public NotInheritable Class FrmTransmit
             End Try
             '46 HEX
             Try
-                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcReadyLiteTimeOut, Constants.TransmitUsage.TcReadyLiteTimeOut, True)
+                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcReadyLiteTimeOut, Constants.TransmitUsage.ReadyLiteTimeOut, True)
                 If message.Equals("failed") OrElse message.Equals("timedout") Then
                     UpdateStatus("Failed transmitting TcReadyLiteTimeOut to Keyless Entry System.", 1)
                     UpdateStatus("Please check COM and connections between the Computer and Relay.", 1)
@@ -566,7 +566,7 @@ Public NotInheritable Class FrmTransmit
             '45 HEX
             Try
 
-                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcAttemptsBeforeDoorbell, Constants.TransmitUsage.TcAttemptsBeforeDoorbell, True)
+                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcAttemptsBeforeDoorbell, Constants.TransmitUsage.AttemptsBeforeDoorbell, True)
                 If message.Equals("failed") OrElse message.Equals("timedout") Then
                     UpdateStatus("Failed transmitting TcAttemptsBeforeDoorbell to Keyless Entry System.", 1)
                     UpdateStatus("Please check COM and connections between the Computer and Relay.", 1)
@@ -582,7 +582,7 @@ Public NotInheritable Class FrmTransmit
             End Try
             '49 HEX
             Try
-                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcDoorStrikeRelay, Constants.TransmitUsage.TcDoorStrikeRelay, True)
+                message = _comHelp.TransmitToTELSAVIA(_comHelp.TcDoorStrikeRelay, Constants.TransmitUsage.DoorStrikeRelay, True)
                 If message.Equals("failed") OrElse message.Equals("timedout") Then
                     UpdateStatus("Failed transmitting TcDoorStrikeRelay to Keyless Entry System.", 1)
                     UpdateStatus("Please check COM and connections between the Computer and Relay.", 1)
@@ -721,7 +721,7 @@ Public NotInheritable Class FrmTransmit
                     'Transmits each code to TELSAVIA
                     codeToTransmit = transmitList(i).CodeToTransmit
                     If Not codeToTransmit.Trim() = String.Empty Then
-                        message = _comHelp.TransmitToTELSAVIA(codeToTransmit, Constants.TransmitUsage.TransmitCodeList, False)
+                        message = _comHelp.TransmitToTELSAVIA(codeToTransmit, Constants.TransmitUsage.CodeTransmit, False)
                         If message.Equals("failed") OrElse message.Equals("timedout") Then
                             UpdateStatus($"Code # {i} Failed", 1)
                             WriteSystemLog(String.Format(_transmitError, "Code To Transmit: " + $"Code # {i} Failed"))
@@ -743,7 +743,7 @@ Public NotInheritable Class FrmTransmit
             ' codeToTransmit still holds the last item's value from the loop, and that value is
             ' sent once more with the flag True. A blank value is not resent.
             If Not codeToTransmit.Trim() = String.Empty Then
-                message = _comHelp.TransmitToTELSAVIA(codeToTransmit, Constants.TransmitUsage.TransmitCodeList, True)
+                message = _comHelp.TransmitToTELSAVIA(codeToTransmit, Constants.TransmitUsage.CodeTransmit, True)
                 If message.Equals("failed") OrElse message.Equals("timedout") Then
                     UpdateStatus($"Code # {codeToTransmit} Failed", 1)
                     WriteSystemLog(String.Format(_transmitError, "Transmit to TELSAVIA: " + $"Code # {codeToTransmit} Failed"))
@@ -762,7 +762,7 @@ Public NotInheritable Class FrmTransmit
                     'Transmits each code to TELSAVIA
                     codeToTransmit = transmitList(i).CodeToTransmit
                     If Not codeToTransmit.Trim() = String.Empty Then
-                        message = _comHelp.TransmitToTELSAVIA(codeToTransmit, Constants.TransmitUsage.TransmitCodeList, False)
+                        message = _comHelp.TransmitToTELSAVIA(codeToTransmit, Constants.TransmitUsage.CodeTransmit, False)
                         If message.Equals("failed") OrElse message.Equals("timedout") Then
                             UpdateStatus($"Code # {i} Failed", 1)
                             WriteSystemLog(String.Format(_transmitError, "Transmit to TELSAVIA: " + $"Code # {codeToTransmit} Failed"))
@@ -809,7 +809,7 @@ Public NotInheritable Class FrmTransmit
                 UpdateStatus(String.Empty, True)
                 WriteSystemLog(String.Format(_transmitSuccess, $"{transmitList.Count - 1} Codes were correctly sent to the TELSAVIA!"))
                 '*** NumberofCodes ****
-                _settings.NumberOfCodes = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.GetTheNumberofCodes, True)
+                _settings.NumberOfCodes = _comHelp.TransmitToTELSAVIA(_comHelp.TcNumberofCodes, Constants.TransmitUsage.NumberofCodes, True)
                 ' This must run before ProcessTransmittedData. It refreshes
                 ' _settings.SerialNumber, which keys the extras rows. WriteSystemLog above has
                 ' already set Constants.LogId, which WriteExtraData uses.
@@ -991,7 +991,7 @@ Public NotInheritable Class FrmTransmit
                 ComHelper.WriteToLogFile($"Unable to open the Comport: {_comHelp.ComPort}")
                 Return
             End If
-            _settings.SerialNumber = _comHelp.TransmitToTELSAVIA(_comHelp.TcSerialNumber, Constants.TransmitUsage.Inquiry, True)
+            _settings.SerialNumber = _comHelp.TransmitToTELSAVIA(_comHelp.TcSerialNumber, Constants.TransmitUsage.SerialNumber, True)
             ' Only "timedout" stops here. Any other reply, "failed" included, goes on to open the
             ' name dialog.
             If _settings.SerialNumber = "timedout" Then
@@ -1014,9 +1014,8 @@ Public NotInheritable Class FrmTransmit
     ''' to _settings.SerialNumber and is returned.
     ''' </summary>
     Private Function SerialNumberCheck() As String
-        Dim message As String = _comHelp.TransmitToTELSAVIA(_comHelp.TcSerialNumber, Constants.TransmitUsage.Inquiry, True)
+        Dim message As String = _comHelp.TransmitToTELSAVIA(_comHelp.TcSerialNumber, Constants.TransmitUsage.SerialNumber, True)
         If (message.ToLower() = "hello") Or String.IsNullOrEmpty(message) Then
-            Dim sn As String = _settings.SchoolSN
             'generate new SN
             Dim NewSN As String = _comHelp.GenerateNewSN()
             Do While _settings.SchoolSN.Contains(NewSN)
