@@ -478,7 +478,7 @@ Public NotInheritable Class FrmTELSAVIA
             Exit Sub
         End If
 
-        If m.Msg = 34640L Then
+        If m.Msg = 34736L Then
             If Not lockScreen Is Nothing Then
                 lockScreen.Close()
                 lockScreen.Dispose()

@@ -31,10 +31,13 @@ Friend NotInheritable Class Ui
         Work.Add(Sub()
                      Try
                          Messages.Clear() : Answers.Clear() : Handlers.Clear() : Seen.Clear() : _failure = Nothing
+                         ' Each test starts as a new run of the programs, with no code list read yet.
+                         TELSAVIA.Utils.CodeLists.ClearAllLists()
+                         TELSAVIA.TELSAVIAHelper.Clearcodes()
                          test()
                          If _failure IsNot Nothing Then Throw _failure
                      Catch ex As Exception
-                         failure = ex
+                         failure = If(_failure, ex)
                      Finally
                          For Each form In Application.OpenForms.Cast(Of Form).ToList()
                              form.Dispose()
@@ -100,12 +103,16 @@ Friend NotInheritable Class Ui
                 If handler.Value Is Nothing Then Continue For
                 Seen.Add(form)
                 Handlers.Remove(handler)
-                Try
-                    handler.Value.Invoke(form)
-                Catch ex As Exception
-                    _failure = If(_failure, ex)
-                    form.Close()
-                End Try
+                ' Run from the form's queue, not from this tick: Mono fires no tick while one runs,
+                ' and the handler may open message boxes of its own.
+                form.BeginInvoke(New MethodInvoker(Sub()
+                                                       Try
+                                                           handler.Value.Invoke(form)
+                                                       Catch ex As Exception
+                                                           _failure = If(_failure, ex)
+                                                           form.Close()
+                                                       End Try
+                                                   End Sub))
             End If
         Next
     End Sub
