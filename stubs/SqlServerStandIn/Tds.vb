@@ -11,6 +11,7 @@ Friend NotInheritable Class TdsConnection
     Private ReadOnly _procedures As Procedures
 
     Public Sub New(client As TcpClient, procedures As Procedures)
+        client.NoDelay = True
         _stream = client.GetStream()
         _procedures = procedures
     End Sub
@@ -82,9 +83,10 @@ Friend NotInheritable Class TdsConnection
             Dim size = Math.Min(PacketSize - 8, payload.Length - offset)
             Dim last = offset + size >= payload.Length
             Dim total = size + 8
-            Dim header = New Byte() {4, CByte(If(last, 1, 0)), CByte(total >> 8), CByte(total And &HFF), 0, 0, packetId, 0}
-            _stream.Write(header, 0, 8)
-            _stream.Write(payload, offset, size)
+            Dim packet(total - 1) As Byte
+            Array.Copy(New Byte() {4, CByte(If(last, 1, 0)), CByte(total >> 8), CByte(total And &HFF), 0, 0, packetId, 0}, packet, 8)
+            Array.Copy(payload, offset, packet, 8, size)
+            _stream.Write(packet, 0, total)
             offset += size
             packetId = CByte((packetId + 1) Mod 256)
             If last Then Exit Do
