@@ -1,6 +1,7 @@
 ' Stand-in for the host program's SQL Server database: listens on 127.0.0.1 at the port given,
 ' loads its tables from the data file given (Data.xml beside this file) and keeps them, with
-' what the clients write, for as long as it runs.
+' what the clients write, for as long as it runs. Port 0 takes a free port; the port taken is
+' printed. Each procedure call is printed with its parameters.
 ' Usage: SqlServerStandIn.exe <port> <data file>
 Imports System.Net
 Imports System.Net.Sockets
@@ -15,7 +16,7 @@ Module Program
         Dim procedures As New Procedures(args(1))
         Dim listener As New TcpListener(IPAddress.Loopback, Integer.Parse(args(0)))
         listener.Start()
-        Console.WriteLine($"SQL Server stand-in listening on 127.0.0.1,{args(0)}")
+        Console.WriteLine($"SQL Server stand-in listening on 127.0.0.1,{CType(listener.LocalEndpoint, IPEndPoint).Port}")
         Do
             Dim client = listener.AcceptTcpClient()
             Dim worker As New Thread(Sub()
