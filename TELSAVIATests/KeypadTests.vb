@@ -12,16 +12,6 @@ Public Class KeypadTests
         Return f.LstStatus.Items.Cast(Of String).ToList()
     End Function
 
-    ''' <summary>
-    ''' What the keypad answers to a command, read through a helper of its own.
-    ''' </summary>
-    Private Shared Function Ask(command As String) As String
-        Using helper As New ComHelper(Keypad.Port)
-            helper.OpenTELSAVIAPort()
-            Return helper.TransmitToTELSAVIA(command, TransmitUsage.CodeDump)
-        End Using
-    End Function
-
     <Fact>
     Public Sub TransmitCodesAreBuiltFromTheSettings()
         Ui.Run(Sub()

@@ -59,13 +59,6 @@ Public Class TransmitTests
                End Sub)
     End Sub
 
-    Private Shared Function Ask(command As String) As String
-        Using helper As New ComHelper(Keypad.Port)
-            helper.OpenTELSAVIAPort()
-            Return helper.TransmitToTELSAVIA(command, TransmitUsage.CodeDump)
-        End Using
-    End Function
-
     <Fact>
     Public Sub DuplicateCodesStopTheTransmitAndAreListed()
         Ui.Run(Sub()

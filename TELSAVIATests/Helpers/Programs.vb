@@ -43,6 +43,16 @@ Friend Module Programs
         Return monitor
     End Function
 
+    ''' <summary>
+    ''' What the keypad answers to a command, read through a helper of its own.
+    ''' </summary>
+    Public Function Ask(command As String) As String
+        Using helper As New ComHelper(Keypad.Port)
+            helper.OpenTELSAVIAPort()
+            Return helper.TransmitToTELSAVIA(command, TransmitUsage.CodeDump)
+        End Using
+    End Function
+
     Public ReadOnly Property CodesFile As String = Path.Combine(Paths.Bin, "codes.telsavia")
 
     ''' <summary>
