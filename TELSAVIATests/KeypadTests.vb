@@ -68,7 +68,7 @@ Public Class KeypadTests
                            Assert.Contains("-- Serial Number: " & settings.SerialNumber, lines)
                            Assert.Contains("-- Model ID Number: KP2500", lines)
                            Assert.Contains("-- Number of Codes: 0", lines)
-                           Assert.True(Paths.Has(keypad.Log, "W: OK") AndAlso Paths.Has(keypad.Log, "B: OK"))
+                           Ui.WaitUntil(Function() Paths.Has(keypad.Log, "W: OK") AndAlso Paths.Has(keypad.Log, "B: OK"), 5)
                            Assert.Equal(settings.SerialNumber, Ask(Chr(27) & "Y"))
                            ' Job 12: Notepad writes the status lines beside the program and hands them to the desktop.
                            Dim output = Path.Combine(Paths.Bin, "output.txt")

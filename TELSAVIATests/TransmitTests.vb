@@ -45,7 +45,7 @@ Public Class TransmitTests
                        Assert.Contains("3 Restricted codes not being transmitted.", lines)
                        Assert.Equal("111122226666777712121313", Ask(Chr(27) & "D"))
                        For Each expected In {"L: OK", "T: OK", "M: OK", "R: OK", "G: OK", "N: 6"}
-                           Assert.True(Paths.Has(keypad.Log, expected), expected)
+                           Ui.WaitUntil(Function() Paths.Has(keypad.Log, expected), 5)
                        Next
                        Dim codes = File.ReadAllLines(CodesFile)
                        Assert.True(IsDate(codes(0)))

@@ -61,6 +61,12 @@ Friend NotInheritable Class Database
     ''' The calls of a procedure that the stand-in ran, with their parameters.
     ''' </summary>
     Public Function CallsOf(procedure As String) As List(Of String)
+        ' The stand-in's output arrives on its own thread: read once it has been quiet a while.
+        Ui.WaitUntil(Function()
+                         Dim now = Calls.Count
+                         Threading.Thread.Sleep(150)
+                         Return now = Calls.Count
+                     End Function)
         SyncLock Calls
             Return Calls.Where(Function(c) c.StartsWith(procedure & " ")).ToList()
         End SyncLock
