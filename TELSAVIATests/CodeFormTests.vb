@@ -61,7 +61,14 @@ Public Class CodeFormTests
                                                            End Sub)
                        main.BtnEditAdditional.PerformClick()
                        Assert.Equal({"Are you sure you want to delete the selected item?"}, Ui.Messages)
-                       Assert.Equal({"Night Cleaner 1919", "Summer Painter 1515", "Ann Lee 4321"}, SavedCodes(ListUsage.Additional))
+                       ' A second opening in the same session edits and saves as the first did.
+                       Ui.WhenShown(Of FrmAdditionalCodes)(Sub(f)
+                                                               Type(f.GridControl1, 0, 0, "Day")
+                                                               f.BtnSave.PerformClick()
+                                                               f.BtnExit.PerformClick()
+                                                           End Sub)
+                       main.BtnEditAdditional.PerformClick()
+                       Assert.Equal({"Day Cleaner 1919", "Summer Painter 1515", "Ann Lee 4321"}, SavedCodes(ListUsage.Additional))
                    End Using
                End Sub)
     End Sub
@@ -132,7 +139,13 @@ Public Class CodeFormTests
                                                            End Sub)
                        main.BtnEditRestricted.PerformClick()
                        Assert.Equal("Do you want to save your changes?", Ui.Messages.Last())
-                       Assert.Equal({"Stolen card 8642"}, SavedCodes(ListUsage.Restricted))
+                       Ui.WhenShown(Of FrmRestrictedCodes)(Sub(f)
+                                                               Type(f.GridControl1, 0, 1, "8643")
+                                                               f.BtnSave.PerformClick()
+                                                               f.BtnExit.PerformClick()
+                                                           End Sub)
+                       main.BtnEditRestricted.PerformClick()
+                       Assert.Equal({"Stolen card 8643"}, SavedCodes(ListUsage.Restricted))
                    End Using
                End Sub)
     End Sub

@@ -19,14 +19,19 @@ Public Class LockTests
         Dim place = main.Location
         Dim hidden As Point
         Dim splashSize As Size
+        Dim splashPlace As Point
         Ui.WhenShown(Of LockScreenHelper.LockSplash)(Sub(splash)
                                                          hidden = main.Location
                                                          splashSize = splash.Size
+                                                         splashPlace = splash.Location
                                                          Post(main, &H87B0)
                                                      End Sub)
+        ' The host program may send the lock message again while the program is locked.
+        Post(main, &H8250)
         Post(main, &H8250)
         Ui.WaitUntil(Function() splashSize.Width > 0 AndAlso main.Location = place)
         Assert.True(hidden.X < -10000 AndAlso hidden.Y < -10000)
+        Assert.True(splashPlace.X >= 0 AndAlso splashPlace.Y >= 0, $"splash at {splashPlace}")
         Assert.True(splashSize.Width >= main.Width AndAlso splashSize.Height >= main.Height)
         Assert.DoesNotContain(Application.OpenForms.Cast(Of Form), Function(f) TypeOf f Is LockScreenHelper.LockSplash)
     End Sub

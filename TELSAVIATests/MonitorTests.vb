@@ -96,7 +96,7 @@ Public Class MonitorTests
                        WriteCodesFile("1111|Maria Lopez - [Zalnevel]")
                        Dim monitor = StartMonitor()
                        Assert.Equal("Stop", monitor.BtnStart.Text)
-                       keypad.Type("1111")
+                       keypad.Type("12S1111")
                        Ui.WaitUntil(Function() Lines(monitor).Contains("1111 - Maria Lopez - [Zalnevel]"))
                        keypad.Type("9999")
                        Ui.WaitUntil(Function() Lines(monitor).Contains("9999 - Invalid Code Entered"))

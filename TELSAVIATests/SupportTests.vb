@@ -40,4 +40,27 @@ Public Class SupportTests
                    End Using
                End Sub)
     End Sub
+
+    <Fact>
+    Public Sub SwitchFilesOlderThan48HoursAreDroppedOnTheirNextCheck()
+        Ui.Run(Sub()
+                   Using pair As New Keypad(withKeypad:=False), helper As New ComHelper(Keypad.Port)
+                       Try
+                           For Each switchFile In {Constants.LogFile, Constants.TimeOutFile}
+                               File.WriteAllText(switchFile, String.Empty)
+                               ' Under Mono a file's creation time follows its last write time.
+                               File.SetLastWriteTime(switchFile, Date.Now.AddHours(-77))
+                           Next
+                           Dim started = Date.Now
+                           Assert.Equal("timedout", helper.TransmitToTELSAVIA(helper.TcBuildDate, TransmitUsage.BuildDate))
+                           Assert.InRange((Date.Now - started).TotalSeconds, 4.5, 8)
+                           Assert.False(File.Exists(Constants.TimeOutFile))
+                           Assert.False(File.Exists(Constants.LogFile))
+                       Finally
+                           File.Delete(Constants.LogFile)
+                           File.Delete(Constants.TimeOutFile)
+                       End Try
+                   End Using
+               End Sub)
+    End Sub
 End Class

@@ -1,6 +1,7 @@
 #!/usr/bin/env bash
 # Starts TELSAVIA (or, with "monitor", TELSAVIAMonitor as TELSAVIA starts it) against the stand-ins:
-# the SQL Server stand-in with stubs/SqlServerStandIn/Data.xml on a free local port, and the keypad
+# the SQL Server stand-in with bin/Data.xml (copied from stubs/SqlServerStandIn/Data.xml at the first
+# start, and kept with what TELSAVIA writes) on a free local port, and the keypad
 # stand-in behind the serial port /dev/ttyS_COM1. TELSAVIA gets that database's connection string,
 # user 7 and school 1. Lines typed here are entered on the keypad. Ctrl+C stops everything.
 # Needs a build (dotnet build TELSAVIA.sln), root (for /dev/ttyS_COM1) and an X display.
@@ -10,7 +11,8 @@ export LC_ALL=C.UTF-8 MONO_IOMAP=all
 trap 'kill $(jobs -p) 2>/dev/null' EXIT
 gcc -shared -fPIC -o bin/ptyioctl.so stubs/Keypad/ptyioctl.c -ldl
 log=$(mktemp)
-mono bin/SqlServerStandIn.exe 0 stubs/SqlServerStandIn/Data.xml > "$log" &
+[ -e bin/Data.xml ] || cp stubs/SqlServerStandIn/Data.xml bin/Data.xml
+mono bin/SqlServerStandIn.exe 0 bin/Data.xml > "$log" &
 until grep -q listening "$log"; do sleep 0.2; done
 port=$(sed -n 's/.*127\.0\.0\.1,//p' "$log" | head -1)
 echo "SQL Server stand-in on 127.0.0.1,$port (its calls: $log)"

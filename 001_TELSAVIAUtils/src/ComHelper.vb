@@ -412,7 +412,7 @@ Public NotInheritable Class ComHelper : Implements IDisposable
         Try
             If File.Exists(Constants.TimeOutFile) Then
                 Dim fi As New FileInfo(Constants.TimeOutFile)
-                If Now.Subtract(fi.CreationTime).Hours > 48 Then
+                If Now.Subtract(fi.CreationTime).TotalHours > 48 Then
                     File.Delete(Constants.TimeOutFile)
                 Else
                     retVal = 15
@@ -671,7 +671,7 @@ Public NotInheritable Class ComHelper : Implements IDisposable
         Try
             If System.IO.File.Exists(Constants.LogFile) Then
                 Dim fi As New FileInfo(Constants.LogFile)
-                If Now.Subtract(fi.CreationTime).Hours > 48 Then
+                If Now.Subtract(fi.CreationTime).TotalHours > 48 Then
                     File.Delete(Constants.LogFile)
                 Else
                     retVal = True

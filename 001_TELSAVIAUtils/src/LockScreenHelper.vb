@@ -14,12 +14,14 @@ Namespace LockScreenHelper
         End Sub
 
         ''' <summary>
-        ''' Returns the largest width and height among the open forms, the size the lock splash
-        ''' needs to stand in for them.
+        ''' Returns the largest width and height among the open forms other than the lock splash,
+        ''' the size the splash needs to stand in for them.
         ''' </summary>
         Public Function RepositionOpenForms() As Size
             Dim maxSize As New Size
             For Each frm As Form In Application.OpenForms.Cast(Of Form).ToList()
+                ' A lock message that comes again while locked leaves the splash in view.
+                If TypeOf frm Is LockSplash Then Continue For
                 maxSize.Width = Math.Max(maxSize.Width, frm.Width)
                 maxSize.Height = Math.Max(maxSize.Height, frm.Height)
                 If Not _positions.ContainsKey(frm) Then _positions.Add(frm, frm.Location)

@@ -37,12 +37,13 @@ Friend NotInheritable Class Paths
 End Class
 
 ''' <summary>
-''' The SQL Server stand-in on a free local port, with the shipped data, for one test.
+''' The SQL Server stand-in on a free local port, with a copy of the shipped data, for one test.
 ''' </summary>
 Friend NotInheritable Class Database
     Implements IDisposable
 
     Private ReadOnly _process As Process
+    Private ReadOnly _dataFile As String = Path.GetTempFileName()
     Public ReadOnly Calls As New List(Of String)
     Public ReadOnly ConnectionString As String
 
@@ -51,7 +52,8 @@ Friend NotInheritable Class Database
         listener.Start()
         Dim port = CType(listener.LocalEndpoint, IPEndPoint).Port
         listener.Stop()
-        _process = Paths.StartProcess("mono", $"""{Path.Combine(Paths.Bin, "SqlServerStandIn.exe")}"" {port} ""{Path.Combine(Paths.Root, "stubs", "SqlServerStandIn", "Data.xml")}""", Calls)
+        File.Copy(Path.Combine(Paths.Root, "stubs", "SqlServerStandIn", "Data.xml"), _dataFile, True)
+        _process = Paths.StartProcess("mono", $"""{Path.Combine(Paths.Bin, "SqlServerStandIn.exe")}"" {port} ""{_dataFile}""", Calls)
         Ui.WaitUntil(Function() Paths.Has(Calls, "listening"))
         ConnectionString = $"Data Source=127.0.0.1,{port};User ID=telsavia;Password=test;Encrypt=False"
         Constants.ConnectionString = ConnectionString
@@ -75,6 +77,8 @@ Friend NotInheritable Class Database
     Public Sub Dispose() Implements IDisposable.Dispose
         SqlConnection.ClearAllPools()
         _process.Kill()
+        _process.WaitForExit()
+        File.Delete(_dataFile)
     End Sub
 End Class
 

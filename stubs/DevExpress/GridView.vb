@@ -192,8 +192,17 @@ Namespace XtraGrid.Views.Grid
                 AddHandler dgv.CellBeginEdit, AddressOf Grid_CellBeginEdit
                 AddHandler dgv.EditingControlShowing, AddressOf Grid_EditingControlShowing
                 AddHandler dgv.ColumnHeaderMouseClick, AddressOf Grid_ColumnHeaderMouseClick
+                AddHandler dgv.Disposed, AddressOf Grid_Disposed
             End Set
         End Property
+
+        ''' <summary>
+        ''' A disposed grid lets go of its list, which outlives the form that showed it.
+        ''' </summary>
+        Private Sub Grid_Disposed(sender As Object, e As EventArgs)
+            If TypeOf _list Is IBindingList Then RemoveHandler CType(_list, IBindingList).ListChanged, AddressOf List_ListChanged
+            _list = Nothing
+        End Sub
 
         Private ReadOnly Property Grid As DataGridView
             Get

@@ -2,7 +2,7 @@
 ' a pseudo-terminal pair whose near end TELSAVIA opens as its serial port, made with
 '   socat pty,raw,echo=0,link=/dev/ttyS_COM1 pty,raw,echo=0,link=/tmp/keypad
 ' Each command is ESC, a letter, its argument bytes and a newline; each answer ends in "$".
-' Each line typed on standard input is sent as a keypad entry: its digits, then "O".
+' Each line typed on standard input is entered on the keypad key by key: its keys, then "O".
 ' Usage: Keypad.exe <far end of the pair>
 Imports System.IO
 Imports System.Text
@@ -29,7 +29,11 @@ Module Keypad
             If line Is Nothing Then
                 Thread.Sleep(Timeout.Infinite)
             ElseIf line.Trim() <> String.Empty Then
-                Send(line.Trim() & "O")
+                ' A keypad sends each key as it is pressed.
+                For Each key In line.Trim() & "O"
+                    Send(key)
+                    Thread.Sleep(150)
+                Next
             End If
         Loop
     End Function

@@ -3,11 +3,14 @@
 
 Friend NotInheritable Class Procedures
     Private ReadOnly _data As New DataSet("Zalnevel")
+    Private ReadOnly _dataFile As String
 
     ''' <summary>
-    ''' Builds the tables with their column types, then reads the rows of the data file.
+    ''' Builds the tables with their column types, then reads the rows of the data file, where
+    ''' each change is written back.
     ''' </summary>
     Public Sub New(dataFile As String)
+        _dataFile = dataFile
         AddTable("Properties", "Name", "Value")
         AddTable("Schools", "SchoolID:I", "SchoolName")
         AddTable("OptionsDefault", "OptionsDefaultID:I", "Description")
@@ -19,6 +22,7 @@ Friend NotInheritable Class Procedures
         AddTable("Transmitted", "ExtraDataID:I", "RecordID:I", "TELSAVIACode", "RecordSource:I")
         AddTable("EventLog", "EventLogID:I", "Severity:I", "EventType:I", "Component:I", "EventDate:D", "ZalnevelUserID:I", "Computer", "EventMessage", "SchoolID:I")
         _data.ReadXml(dataFile, XmlReadMode.IgnoreSchema)
+        _data.AcceptChanges()
     End Sub
 
     Private Sub AddTable(name As String, ParamArray columns As String())
@@ -47,6 +51,10 @@ Friend NotInheritable Class Procedures
         SyncLock _data
             Console.WriteLine($"{name} {String.Join(", ", p.Select(Function(kv) $"@{kv.Key}={kv.Value}"))}")
             Dim result = RunProcedure(name, p)
+            If _data.HasChanges() Then
+                _data.AcceptChanges()
+                _data.WriteXml(_dataFile)
+            End If
             Return If(result Is Nothing, New List(Of DataTable), New List(Of DataTable) From {result})
         End SyncLock
     End Function
@@ -97,7 +105,6 @@ Friend NotInheritable Class Procedures
                 For Each row In Rows("Transmitted", Function(r) Same(r("ExtraDataID"), p("ExtraDataID")))
                     row.Delete()
                 Next
-                _data.AcceptChanges()
             Case "G_TELSAVIA_Transmitted_InsertRecord"
                 _data.Tables("Transmitted").Rows.Add(p("ExtraDataID"), p("RecordID"), p("TELSAVIACode"), p("RecordSource"))
             Case "G_EventLog_Insert_Identity"
@@ -122,7 +129,6 @@ Friend NotInheritable Class Procedures
                 For Each row In Rows("Codes", Function(r) Same(r("ID"), p("ID")))
                     row.Delete()
                 Next
-                _data.AcceptChanges()
             Case Else
                 Throw New SqlError(2812, 16, 62, $"Could not find stored procedure '{name}'.")
         End Select

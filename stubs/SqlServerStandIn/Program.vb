@@ -1,6 +1,6 @@
 ' Stand-in for the host program's SQL Server database: listens on 127.0.0.1 at the port given,
-' loads its tables from the data file given (Data.xml beside this file) and keeps them, with
-' what the clients write, for as long as it runs. Port 0 takes a free port; the port taken is
+' loads its tables from the data file given (a copy of Data.xml beside this file) and writes
+' what the clients change back to that file. Port 0 takes a free port; the port taken is
 ' printed. Each procedure call is printed with its parameters.
 ' Usage: SqlServerStandIn.exe <port> <data file>
 Imports System.Net
