@@ -192,14 +192,15 @@ Namespace XtraGrid.Views.Grid
                 AddHandler dgv.CellBeginEdit, AddressOf Grid_CellBeginEdit
                 AddHandler dgv.EditingControlShowing, AddressOf Grid_EditingControlShowing
                 AddHandler dgv.ColumnHeaderMouseClick, AddressOf Grid_ColumnHeaderMouseClick
-                AddHandler dgv.Disposed, AddressOf Grid_Disposed
+                AddHandler dgv.Disposed, Sub(sender, e) Unbind()
             End Set
         End Property
 
         ''' <summary>
-        ''' A disposed grid lets go of its list, which outlives the form that showed it.
+        ''' Lets go of the list, on a rebind and when the grid is disposed: the list outlives the
+        ''' form that showed it.
         ''' </summary>
-        Private Sub Grid_Disposed(sender As Object, e As EventArgs)
+        Private Sub Unbind()
             If TypeOf _list Is IBindingList Then RemoveHandler CType(_list, IBindingList).ListChanged, AddressOf List_ListChanged
             _list = Nothing
         End Sub
@@ -220,7 +221,7 @@ Namespace XtraGrid.Views.Grid
         End Property
 
         Friend Sub Bind(dataSource As Object)
-            If TypeOf _list Is IBindingList Then RemoveHandler CType(_list, IBindingList).ListChanged, AddressOf List_ListChanged
+            Unbind()
             _list = TryCast(dataSource, IList)
             _properties = ListBindingHelper.GetListItemProperties(dataSource)
             Grid.Columns.Clear()
