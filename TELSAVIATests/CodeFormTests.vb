@@ -107,16 +107,46 @@ Public Class CodeFormTests
                        CodeLists.LoadLists(New TELSAVIASettings(1), False, False)
                        Using f As New FrmAdditionalCodes(1)
                            f.Show()
+                           ' A row that fails its validation stops the save.
                            Type(f.GridControl1, 3, 0, "Dup")
+                           Ui.Answer("Yes")
+                           f.BtnSave.PerformClick()
+                           Ui.WaitUntil(Function() Ui.Messages.Count = 1)
+                           Assert.Equal("The code is invalid! Do you want to correct the record?", Ui.Messages(0))
                            Type(f.GridControl1, 3, 2, "5555")
                            f.BtnSave.PerformClick()
-                           Assert.Equal({"The TELSAVIA Code '5555' is in use and cannot be duplicated."}, Ui.Messages)
+                           Assert.Equal("The TELSAVIA Code '5555' is in use and cannot be duplicated.", Ui.Messages(1))
                            Assert.Equal(3, f.GridView1.FocusedRowHandle)
                            Ui.Answer("No")
                            f.Close()
                        End Using
                        Assert.Equal({"Front Office 1212", "Night Cleaner 1313", "Summer Painter 1515"}, SavedCodes(ListUsage.Additional))
                        Assert.Equal(3, CodeLists.AdditionalCodes.Count)
+                   End Using
+               End Sub)
+    End Sub
+
+    <Fact>
+    Public Sub ASaveThatFailsOnCloseKeepsTheFormOpenWithItsEdits()
+        Ui.Run(Sub()
+                   Using database As New Database
+                       CodeLists.LoadLists(New TELSAVIASettings(1), False, False)
+                       TELSAVIASettings.NumDigits = 4
+                       Using additional As New FrmAdditionalCodes(1), restricted As New FrmRestrictedCodes(1)
+                           For Each f As Form In New Form() {additional, restricted}
+                               f.Show()
+                               Type(CType(Ui.Field(f, "_GridControl1"), GridControl), 0, 0, "Changed")
+                               Constants.ConnectionString = "Data Source=127.0.0.1,1;Connect Timeout=2;Encrypt=False"
+                               Ui.Answer("Yes")
+                               f.Close()
+                               Assert.True(f.Visible)
+                               Constants.ConnectionString = database.ConnectionString
+                               Ui.Answer("Yes")
+                               f.Close()
+                           Next
+                       End Using
+                       Assert.Equal("Changed Office 1212", SavedCodes(ListUsage.Additional)(0))
+                       Assert.Equal({"Changed 1414"}, SavedCodes(ListUsage.Restricted))
                    End Using
                End Sub)
     End Sub

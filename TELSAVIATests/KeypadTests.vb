@@ -49,8 +49,24 @@ Public Class KeypadTests
                                                                       keypadEnd.Write({AscW("4"c), AscW("$"c)}, 0, 2) : keypadEnd.Flush()
                                                                   End Sub)
                            Assert.Equal("074", helper.TransmitToTELSAVIA(helper.TcBuildDate, TransmitUsage.BuildDate))
+                           ' A reply that is still coming without its "$" when the time is up is no reply.
+                           Dim trickle = Threading.Tasks.Task.Run(Sub()
+                                                                      For n = 1 To 10
+                                                                          Threading.Thread.Sleep(700)
+                                                                          keypadEnd.WriteByte(AscW("0"c)) : keypadEnd.Flush()
+                                                                      Next
+                                                                  End Sub)
+                           Assert.Equal("timedout", helper.TransmitToTELSAVIA(helper.TcBuildDate, TransmitUsage.BuildDate))
+                           trickle.Wait()
                        End Using
                    End Using
+                   ' A port that is not there, or a name that makes no port, finds no keypad.
+                   For Each port In {"/dev/ttyS_COM8", "None Selected"}
+                       Using helper As New ComHelper(port)
+                           Assert.Equal("failed", helper.TransmitToTELSAVIA(helper.TcBuildDate, TransmitUsage.BuildDate))
+                           Assert.False(helper.PingTELSAVIA())
+                       End Using
+                   Next
                End Sub)
     End Sub
 
@@ -99,6 +115,11 @@ Public Class KeypadTests
                                                         End Sub)
                        Ui.WhenShown(Of FrmOptions)(Sub(f)
                                                        f.FriendlyName2.PerformClick()
+                                                       ' Choosing another port lets go of the one in use.
+                                                       Dim used = CType(Ui.Field(f, "_comHelper"), ComHelper)
+                                                       Assert.True(used.IsTELSAVIAPortOpen)
+                                                       f.CboSerialPort.SelectedIndex = 0
+                                                       Assert.False(used.IsTELSAVIAPortOpen)
                                                        f.Button1.PerformClick()
                                                    End Sub)
                        main.BtnOptions.PerformClick()

@@ -27,6 +27,7 @@ Public Class LibraryTests
     <Fact>
     Public Sub ParseEnumMatchesNamesAndRefusesEmptyOrUnknownValues()
         Assert.Equal(ImportType.VisibleOnly, Constants.ParseEnum(GetType(ImportType), "visibleonly", True))
+        Assert.Equal(ImportType.DoNotImport, Constants.ParseEnum(GetType(ImportType), "DoNotImport"))
         Assert.Throws(Of ArgumentNullException)(Function() Constants.ParseEnum(GetType(ImportType), "", False))
         Assert.Throws(Of ArgumentException)(Function() Constants.ParseEnum(GetType(ImportType), "Everything", False))
     End Sub

@@ -26,7 +26,8 @@ Public Class LockTests
                                                          splashPlace = splash.Location
                                                          Post(main, &H87B0)
                                                      End Sub)
-        ' The host program may send the lock message again while the program is locked.
+        ' An unlock may come before any lock, and the lock message again while locked.
+        Post(main, &H87B0)
         Post(main, &H8250)
         Post(main, &H8250)
         Ui.WaitUntil(Function() splashSize.Width > 0 AndAlso main.Location = place)

@@ -132,13 +132,13 @@ Public Class MonitorTests
                            AddHandler helper.PropertyChanged, Sub(sender, e) entered.Add(helper.EnteredCode)
                            helper.OpenTELSAVIAPort()
                            helper.StartMonitoring()
-                           For Each part In {"12", "S", "34", "5O"}
+                           For Each part In {"12", "S", "34", "5O", "7S89O"}
                                keypadEnd.Write(Text.Encoding.ASCII.GetBytes(part), 0, part.Length)
                                keypadEnd.Flush()
                                Threading.Thread.Sleep(100)
                            Next
-                           Ui.WaitUntil(Function() entered.Count > 0)
-                           Assert.Equal({"345"}, entered)
+                           Ui.WaitUntil(Function() entered.Count > 1)
+                           Assert.Equal({"345", "89"}, entered)
                        End Using
                    End Using
                End Sub)

@@ -375,8 +375,8 @@ Public NotInheritable Class ComHelper : Implements IDisposable
 
     ''' <summary>
     ''' Runs from the DataReceived handler on the serial port's event thread, so UI subscribers must
-    ''' marshal. Text accumulates until it ends in "O", and any "S" discards what has arrived so
-    ''' far. For example, "12S" is dropped and a following "34O" yields "34".
+    ''' marshal. Text accumulates until it ends in "O", and an "S" discards what came before it.
+    ''' For example, "12S" is dropped and a following "34O" yields "34", as does "12S34O" at once.
     ''' </summary>
     Private Sub ReadMonitor()
 
@@ -386,8 +386,9 @@ Public NotInheritable Class ComHelper : Implements IDisposable
                 enteredCode = enteredCode & _port.ReadExisting()
                 If enteredCode.Length > 0 Then
                     If enteredCode.Contains("S") Then
-                        enteredCode = String.Empty
-                    ElseIf enteredCode.Substring(enteredCode.Length - 1, 1) = "O" Then
+                        enteredCode = enteredCode.Substring(enteredCode.LastIndexOf("S") + 1)
+                    End If
+                    If enteredCode.Length > 0 AndAlso enteredCode.Substring(enteredCode.Length - 1, 1) = "O" Then
                         Exit Do
                     End If
                 End If
@@ -499,9 +500,9 @@ Public NotInheritable Class ComHelper : Implements IDisposable
                     'Return the retValue
                     WriteToLogFile("output: " & checkResp)
 
-                    ' Drops the final character, which is the "$" terminator when it arrived.
-                    ' Empty or whitespace-only replies become "timedout" or "failed".
-                    If checkResp.Trim().Length > 0 Then
+                    ' Drops the "$" terminator. A reply cut off by the timeout, or an empty or
+                    ' whitespace-only one, becomes "timedout" or "failed".
+                    If checkResp.Trim().Length > 0 AndAlso Not delay Then
                         retValue = checkResp.Substring(0, checkResp.Length - 1)
                     Else
                         If delay Then
@@ -517,15 +518,18 @@ Public NotInheritable Class ComHelper : Implements IDisposable
 
                 WriteToLogFile("retValue: " & retValue)
 
+            Else
+                retValue = "failed"
             End If
 
         Catch ex As IO.IOException
-            ' An I/O error returns "failed". Any other exception is only logged and leaves the
-            ' empty string.
+            ' An I/O error returns "failed", and so does any other exception, such as a port that
+            ' was never created or is in use.
             WriteToLogFile("IO.IOException: " & ex.ToString())
             retValue = "failed"
         Catch ex As Exception
             WriteToLogFile("Exception: " & ex.ToString())
+            retValue = "failed"
         Finally
 
         End Try

@@ -150,7 +150,7 @@ Public NotInheritable Class Constants
         End Try
     End Function
 
-    Public Shared Function ParseEnum(ByVal enumType As Type, ByVal value As String) As Boolean
+    Public Shared Function ParseEnum(ByVal enumType As Type, ByVal value As String) As Object
         Return ParseEnum(enumType, value, False)
     End Function
 

@@ -9,9 +9,11 @@ Public NotInheritable Class MachineSpecificSetting
 		Get
 			' Clearing the cached value makes every read recompute the identifier, so it reflects
 			' the session the code is running in at that moment.
-			_uniqueIdentifier = String.Empty
-			GetIdentifier()
-			Return _uniqueIdentifier
+			SyncLock GetType(MachineSpecificSetting)
+				_uniqueIdentifier = String.Empty
+				GetIdentifier()
+				Return _uniqueIdentifier
+			End SyncLock
 		End Get
 	End Property
 

@@ -502,7 +502,8 @@ Public NotInheritable Class SqlDataAccessLayer
 		Catch ex As SqlException
 			Throw TranslateException(ex)
 		Finally
-			If behavior = CommandBehavior.CloseConnection Then
+			' A reader that was returned closes the connection itself when it is closed.
+			If behavior = CommandBehavior.CloseConnection AndAlso reader Is Nothing Then
 				Close()
 			End If
 		End Try
@@ -694,7 +695,7 @@ Public NotInheritable Class SqlDataAccessLayer
 		Return result
 	End Function
 
-	Private Shared _callDurationBegin As DateTime
+	Private _callDurationBegin As DateTime
 
 	Private Sub Prepare(ByVal executeType As String)
 		_eventId += 1

@@ -297,8 +297,7 @@ Public NotInheritable Class TELSAVIASettings
         SaveMainOriginalValues()
     End Sub
     ''' <summary>
-    ''' The original values are not refreshed here, so the dirty flags still compare against the
-    ''' previous originals. NumDigits is not updated either.
+    ''' The original values are refreshed after both database writes. NumDigits is not updated.
     ''' </summary>
     Public Sub SaveAll()
         Using dataLayer As New SqlDataAccessLayer
@@ -324,6 +323,7 @@ Public NotInheritable Class TELSAVIASettings
             dataLayer.ExecuteNonQuery()
         End Using
         SetSettingToOptionsSchool()
+        SaveAllOriginalValues()
     End Sub
     Private Sub SaveSettingOriginalValues()
         _originalSerialPort = SerialPort
@@ -581,9 +581,12 @@ Public NotInheritable Class TELSAVIASettings
             dataLayer.Query = "G_ExtrasData_TELSAVIA_SetFriendlyName"
             dataLayer.AddParameter("@SchoolID", Me.SchoolID)
             dataLayer.AddParameter("@KeyValue", $"{Me.SerialNumber}")
-            ' This reads through the FriendlyName property, so an empty name is sent as the
-            ' not-configured text.
-            dataLayer.AddParameter("@Data1", $"{Me.FriendlyName}")
+            ' The not-configured text is sent as an empty name, so it is never stored as a name.
+            If Me.FriendlyName = "FriendlyName is Not Configured" Then
+                dataLayer.AddParameter("@Data1", "")
+            Else
+                dataLayer.AddParameter("@Data1", $"{Me.FriendlyName}")
+            End If
 
             returnValue = dataLayer.ExecuteScalarInt()
 

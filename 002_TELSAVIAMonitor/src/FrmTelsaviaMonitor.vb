@@ -317,7 +317,7 @@ Public NotInheritable Class FrmTelsaviaMonitor
                 lockScreen = Nothing
                 isLocked = False
             End If
-            _formLoop.RestoreOpenFormPositions()
+            If _formLoop IsNot Nothing Then _formLoop.RestoreOpenFormPositions()
             Return
         End If
         MyBase.WndProc(m)

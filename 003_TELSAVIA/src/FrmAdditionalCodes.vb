@@ -67,7 +67,7 @@ Public NotInheritable Class FrmAdditionalCodes
 
         Catch ex As Exception
             Cursor = Cursors.Default
-            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Question)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             _isLoaded = True
             Cursor = Cursors.Default
@@ -121,7 +121,7 @@ Public NotInheritable Class FrmAdditionalCodes
 
         Catch ex As Exception
             Cursor = Cursors.Default
-            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Question)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
         Finally
             GridViewHelper.UnhighlightFocusedRow(GridView1)
             GridView1.MakeRowVisible(GridView1.FocusedRowHandle, True)
@@ -133,9 +133,10 @@ Public NotInheritable Class FrmAdditionalCodes
         Try
             Cursor = Cursors.WaitCursor
             ' Commits the cell being edited and the current row before checking, so a value still
-            ' being typed is included. Committing the row also raises ValidateRow.
+            ' being typed is included. Committing the row also raises ValidateRow, and a row that
+            ' fails it stops the save.
             GridView1.PostEditor()
-            GridView1.UpdateCurrentRow()
+            If Not GridView1.UpdateCurrentRow() Then Return False
 
             TELSAVIAHelper.Clearcodes()
             ' Rows are checked in view order. The first duplicate is focused and highlighted, and
@@ -156,7 +157,8 @@ Public NotInheritable Class FrmAdditionalCodes
             GridViewHelper.UnhighlightFocusedRow(GridView1)
         Catch ex As Exception
             Cursor = Cursors.Default
-            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Question)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
         Finally
             Cursor = Cursors.Default
         End Try

@@ -168,6 +168,8 @@ Public NotInheritable Class FrmOptions
         ' This stops the selection made during load from replacing the ComHelper.
         If _isLoaded Then
             _settings.SerialPort = CboSerialPort.SelectedItem.ToString
+            ' The port of the previous helper is released before the new one takes its place.
+            If _comHelper.IsTELSAVIAPortOpen Then _comHelper.CloseTELSAVIAPort()
             ' And Now We should connect 
             _comHelper = New ComHelper(_settings.SerialPort)
         End If
@@ -227,7 +229,8 @@ Public NotInheritable Class FrmOptions
     End Sub
 
     Private Sub FrmOptions_Closing(sender As Object, e As CancelEventArgs) Handles Me.Closing
-        ' The port is released when the dialog closes.
+        ' The port and the timer are released when the dialog closes.
         If _comHelper.IsTELSAVIAPortOpen Then _comHelper.CloseTELSAVIAPort()
+        If _dirtyTimer IsNot Nothing Then _dirtyTimer.Dispose()
     End Sub
 End Class

@@ -21,7 +21,8 @@ Public NotInheritable Class FrmRestrictedCodes
         If BtnSave.Enabled Then
             Select Case MessageBox.Show(Me, "Do you want to save your changes?", "Save Changes", MessageBoxButtons.YesNoCancel, MessageBoxIcon.Question)
                 Case Windows.Forms.DialogResult.Yes
-                    SaveEverything()
+                    ' A failed save keeps the form open with the edits.
+                    If Not SaveEverything() Then e.Cancel = True
                 Case System.Windows.Forms.DialogResult.No
                     ' Choosing No discards the pending edits held in the shared code list.
                     CodeLists.CancelChanges(Constants.ListUsage.Restricted)
@@ -65,7 +66,7 @@ Public NotInheritable Class FrmRestrictedCodes
 
         Catch ex As Exception
             Me.Cursor = Cursors.Default
-            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Question)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         Finally
             Me.Cursor = Cursors.Default
@@ -118,7 +119,7 @@ Public NotInheritable Class FrmRestrictedCodes
 
         Catch ex As Exception
             Me.Cursor = Cursors.Default
-            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Question)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
 
         Finally
             ' This runs on every path, including No and errors, so the highlight never sticks.
@@ -132,7 +133,7 @@ Public NotInheritable Class FrmRestrictedCodes
         SaveEverything()
     End Sub
 
-    Private Sub SaveEverything()
+    Private Function SaveEverything() As Boolean
         Try
             Me.Cursor = Cursors.WaitCursor
 
@@ -140,12 +141,14 @@ Public NotInheritable Class FrmRestrictedCodes
 
         Catch ex As Exception
             Me.Cursor = Cursors.Default
-            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Question)
+            MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Return False
 
         Finally
             Me.Cursor = Cursors.Default
         End Try
-    End Sub
+        Return True
+    End Function
 
     Private Sub FrmRestrictedCodes_QueryAccessibilityHelp(sender As Object, e As QueryAccessibilityHelpEventArgs) Handles Me.QueryAccessibilityHelp
         If GridView1.DataRowCount > 0 Then

@@ -485,8 +485,8 @@ Public NotInheritable Class FrmTELSAVIA
                 lockScreen = Nothing
                 isLocked = False
             End If
-            ' This runs even when no splash was open.
-            _formLoop.RestoreOpenFormPositions()
+            ' This runs even when no splash was open, once a lock message has come.
+            If _formLoop IsNot Nothing Then _formLoop.RestoreOpenFormPositions()
             Exit Sub
         End If
 

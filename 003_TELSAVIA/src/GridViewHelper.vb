@@ -258,8 +258,8 @@ Public NotInheritable Class GridViewHelper
                         view.FocusedRowHandle = 0
                     End If
                 Case NewItemRowPosition.Bottom
-                    ' With one row or none, focus stays on the new-item row.
-                    If view.RowCount > 1 Then
+                    ' With no rows, focus stays on the new-item row.
+                    If view.RowCount > 0 Then
                         view.FocusedRowHandle = view.RowCount - 1
                     Else
                         view.FocusedRowHandle = GridControl.NewItemRowHandle
@@ -302,7 +302,8 @@ Public NotInheritable Class GridViewHelper
         If gridView.RowCount > 0 Then
             If activateEditor Then
                 gridView.ShowEditor()
-                gridView.ActiveEditor.Select()
+                ' A read-only column opens no editor.
+                If gridView.ActiveEditor IsNot Nothing Then gridView.ActiveEditor.Select()
             End If
         End If
     End Sub
@@ -375,7 +376,7 @@ Public NotInheritable Class GridViewHelper
                     view.FocusedRowHandle = GridControl.NewItemRowHandle
                 End If
             Else
-                If view.RowCount > 1 Then
+                If view.RowCount > 0 Then
                     view.FocusedRowHandle = view.RowCount - 1
                 Else
                     view.FocusedRowHandle = GridControl.NewItemRowHandle

@@ -735,6 +735,7 @@ Public NotInheritable Class FrmTransmit
                         End If
                     End If
                 Catch ex As Exception
+                    UpdateStatus($"Code # {i} Failed: {ex.Message}", 1)
                 End Try
 
                 IncrementProgressBar()
@@ -784,6 +785,7 @@ Public NotInheritable Class FrmTransmit
                         End If
                     End If
                 Catch ex As Exception
+                    UpdateStatus($"Code # {i} Failed: {ex.Message}", 1)
                 End Try
 
                 IncrementProgressBar()
@@ -1005,6 +1007,10 @@ Public NotInheritable Class FrmTransmit
 
         Catch ex As Exception
             MessageBox.Show(Me, ex.Message, "Error", MessageBoxButtons.OK, MessageBoxIcon.Error)
+        Finally
+            If _comHelp IsNot Nothing Then
+                _comHelp.CloseTELSAVIAPort()
+            End If
         End Try
     End Sub
     ''' <summary>

@@ -54,10 +54,10 @@ Public NotInheritable Class TELSAVIAHelper
             da.AddParameter("@IncludeHiddenAccounts", True)
             da.AddParameter("@IncludeHiddenEmployees", True)
             da.AddParameter("@IncludeHiddenVendors", True)
-            ' The check boxes' CheckState on FrmTELSAVIA is passed, so the loaded codes follow the
-            ' form's current filter state.
-            da.AddParameter("@EnrolledOnly", FrmTELSAVIA.CkBxEnrolled.CheckState)
-            da.AddParameter("@EmployedOnly", FrmTELSAVIA.CkBxEmployed.CheckState)
+            ' Every code is loaded, whatever the form's filters, so a code in use by someone who
+            ' is not enrolled or employed is still a duplicate.
+            da.AddParameter("@EnrolledOnly", False)
+            da.AddParameter("@EmployedOnly", False)
 
             Using dt = da.ExecuteDataTable
                 If dt IsNot Nothing Then

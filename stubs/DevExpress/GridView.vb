@@ -496,12 +496,14 @@ Namespace XtraGrid.Views.Grid
         End Sub
 
         ''' <summary>
-        ''' Validates the focused row and, when it is valid, commits it.
+        ''' Validates the focused row and, when it is valid, commits it; returns whether it was valid.
         ''' </summary>
-        Public Sub UpdateCurrentRow()
+        Public Function UpdateCurrentRow() As Boolean
             PostEditor()
-            If IsRowValid(CurrentIndex) Then CommitRow(CurrentIndex)
-        End Sub
+            If Not IsRowValid(CurrentIndex) Then Return False
+            CommitRow(CurrentIndex)
+            Return True
+        End Function
 
         ''' <summary>
         ''' Drops the focused row's edits: an item that the new-item row added leaves the list,
