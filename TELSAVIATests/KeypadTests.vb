@@ -114,13 +114,13 @@ Public Class KeypadTests
                                                             f.BtnSave.PerformClick()
                                                         End Sub)
                        Ui.WhenShown(Of FrmOptions)(Sub(f)
-                                                       f.FriendlyName2.PerformClick()
+                                                       f.BtnSetName.PerformClick()
                                                        ' Choosing another port lets go of the one in use.
                                                        Dim used = CType(Ui.Field(f, "_comHelper"), ComHelper)
                                                        Assert.True(used.IsTELSAVIAPortOpen)
                                                        f.CboSerialPort.SelectedIndex = 0
                                                        Assert.False(used.IsTELSAVIAPortOpen)
-                                                       f.Button1.PerformClick()
+                                                       f.BtnExit.PerformClick()
                                                    End Sub)
                        main.BtnOptions.PerformClick()
                        Assert.Equal("ab12cd", shownSerial)
@@ -133,7 +133,7 @@ Public Class KeypadTests
                                                             f.BtnCancel.PerformClick()
                                                         End Sub)
                        Ui.WhenShown(Of FrmTransmit)(Sub(f)
-                                                        f.FriendlyName1.PerformClick()
+                                                        f.BtnSetName.PerformClick()
                                                         f.BtnExit.PerformClick()
                                                     End Sub)
                        main.BtnTransmit.PerformClick()
@@ -148,11 +148,11 @@ Public Class KeypadTests
                    Using database As New Database
                        Using f As New FrmOptions(New TELSAVIASettings(1), Nothing)
                            f.Show()
-                           f.FriendlyName2.PerformClick()
+                           f.BtnSetName.PerformClick()
                        End Using
                        Using f As New FrmOptions(SettingsWithPort("/dev/ttyS_COM8"), Nothing)
                            f.Show()
-                           f.FriendlyName2.PerformClick()
+                           f.BtnSetName.PerformClick()
                        End Using
                        Assert.StartsWith("A Serial Port is not selected.", Ui.Messages(0))
                        Assert.StartsWith("Unable to open the Comport: /dev/ttyS_COM8", Ui.Messages(1))

@@ -54,7 +54,7 @@ Public Class SettingsTests
                                                        f.CboUnlockDoor.SelectedIndex = 5
                                                        Ui.WaitUntil(Function() f.BtnSave.Enabled)
                                                        f.BtnSave.PerformClick()
-                                                       f.Button1.PerformClick()
+                                                       f.BtnExit.PerformClick()
                                                    End Sub)
                        main.BtnOptions.PerformClick()
                        Assert.Equal({"You will need to log out of Zalnevel for the settings to take affect."}, Ui.Messages)
@@ -66,7 +66,7 @@ Public Class SettingsTests
                                                        Assert.Equal(3, f.CboCodeEntryDelay.SelectedIndex)
                                                        f.CboWaitFor.SelectedIndex = 4
                                                        Ui.Answer("No")
-                                                       f.Button1.PerformClick()
+                                                       f.BtnExit.PerformClick()
                                                    End Sub)
                        Dim settings = CType(Ui.Field(main, "_settings"), TELSAVIASettings)
                        main.BtnOptions.PerformClick()

@@ -50,8 +50,8 @@ Partial Class FrmOptions
         Me.Label5 = New System.Windows.Forms.Label()
         Me.Label4 = New System.Windows.Forms.Label()
         Me.BtnSave = New System.Windows.Forms.Button()
-        Me.Button1 = New System.Windows.Forms.Button()
-        Me.FriendlyName2 = New System.Windows.Forms.Button()
+        Me.BtnExit = New System.Windows.Forms.Button()
+        Me.BtnSetName = New System.Windows.Forms.Button()
         Me.GroupBox1.SuspendLayout()
         Me.GroupBox2.SuspendLayout()
         Me.GroupBox3.SuspendLayout()
@@ -352,42 +352,42 @@ Partial Class FrmOptions
         Me.BtnSave.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
         Me.BtnSave.UseVisualStyleBackColor = True
         '
-        'Button1
+        'BtnExit
         '
-        Me.Button1.Image = My.Resources.Resources.ExitForm_24
-        Me.Button1.Location = New System.Drawing.Point(494, 264)
-        Me.Button1.Name = "Button1"
-        Me.Button1.Size = New System.Drawing.Size(58, 62)
-        Me.Button1.TabIndex = 7
-        Me.Button1.Text = "Exit"
-        Me.Button1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        Me.Button1.UseVisualStyleBackColor = True
+        Me.BtnExit.Image = My.Resources.Resources.ExitForm_24
+        Me.BtnExit.Location = New System.Drawing.Point(494, 264)
+        Me.BtnExit.Name = "BtnExit"
+        Me.BtnExit.Size = New System.Drawing.Size(58, 62)
+        Me.BtnExit.TabIndex = 7
+        Me.BtnExit.Text = "Exit"
+        Me.BtnExit.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.BtnExit.UseVisualStyleBackColor = True
         '
-        'FriendlyName2
+        'BtnSetName
         '
-        Me.FriendlyName2.Image = My.Resources.Resources.Edit_24
-        Me.FriendlyName2.Location = New System.Drawing.Point(494, 128)
-        Me.FriendlyName2.MaximumSize = New System.Drawing.Size(58, 62)
-        Me.FriendlyName2.Name = "FriendlyName2"
-        Me.FriendlyName2.Size = New System.Drawing.Size(58, 62)
-        Me.FriendlyName2.TabIndex = 5
-        Me.FriendlyName2.Text = "Set Name"
-        Me.FriendlyName2.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        Me.FriendlyName2.UseVisualStyleBackColor = True
+        Me.BtnSetName.Image = My.Resources.Resources.Edit_24
+        Me.BtnSetName.Location = New System.Drawing.Point(494, 128)
+        Me.BtnSetName.MaximumSize = New System.Drawing.Size(58, 62)
+        Me.BtnSetName.Name = "BtnSetName"
+        Me.BtnSetName.Size = New System.Drawing.Size(58, 62)
+        Me.BtnSetName.TabIndex = 5
+        Me.BtnSetName.Text = "Set Name"
+        Me.BtnSetName.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.BtnSetName.UseVisualStyleBackColor = True
         '
         'FrmOptions
         '
         Me.AutoScaleDimensions = New System.Drawing.SizeF(6.0!, 13.0!)
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(564, 338)
-        Me.Controls.Add(Me.FriendlyName2)
+        Me.Controls.Add(Me.BtnSetName)
         Me.Controls.Add(Me.BtnSave)
         Me.Controls.Add(Me.GroupBox2)
         Me.Controls.Add(Me.GroupBox3)
         Me.Controls.Add(Me.GroupBox4)
         Me.Controls.Add(Me.GroupBox5)
         Me.Controls.Add(Me.GroupBox1)
-        Me.Controls.Add(Me.Button1)
+        Me.Controls.Add(Me.BtnExit)
         Me.FormBorderStyle = System.Windows.Forms.FormBorderStyle.FixedSingle
         Me.HelpButton = True
         Me.MaximizeBox = False
@@ -411,7 +411,7 @@ Partial Class FrmOptions
 
     End Sub
 
-    Friend WithEvents Button1 As Button
+    Friend WithEvents BtnExit As Button
     Friend WithEvents GroupBox1 As GroupBox
     Friend WithEvents Label1 As Label
     Friend WithEvents CboSerialPort As ComboBox
@@ -440,5 +440,5 @@ Partial Class FrmOptions
     Friend WithEvents Label4 As Label
     Friend WithEvents BtnSave As Button
     Friend WithEvents Label11 As Label
-    Friend WithEvents FriendlyName2 As Button
+    Friend WithEvents BtnSetName As Button
 End Class

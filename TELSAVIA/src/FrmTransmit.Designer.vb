@@ -28,7 +28,7 @@ Partial Class FrmTransmit
         Me.BtnInquire = New System.Windows.Forms.Button()
         Me.BtnTransmit = New System.Windows.Forms.Button()
         Me.BtnExit = New System.Windows.Forms.Button()
-        Me.FriendlyName1 = New System.Windows.Forms.Button()
+        Me.BtnSetName = New System.Windows.Forms.Button()
         Me.lblInstructions = New System.Windows.Forms.Label()
         Me.SuspendLayout()
         '
@@ -95,17 +95,17 @@ Partial Class FrmTransmit
         Me.BtnExit.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
         Me.BtnExit.UseVisualStyleBackColor = True
         '
-        'FriendlyName1
+        'BtnSetName
         '
-        Me.FriendlyName1.Image = My.Resources.Resources.Edit_24
-        Me.FriendlyName1.Location = New System.Drawing.Point(352, 237)
-        Me.FriendlyName1.MaximumSize = New System.Drawing.Size(58, 62)
-        Me.FriendlyName1.Name = "FriendlyName1"
-        Me.FriendlyName1.Size = New System.Drawing.Size(58, 62)
-        Me.FriendlyName1.TabIndex = 9
-        Me.FriendlyName1.Text = "Set Name"
-        Me.FriendlyName1.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
-        Me.FriendlyName1.UseVisualStyleBackColor = True
+        Me.BtnSetName.Image = My.Resources.Resources.Edit_24
+        Me.BtnSetName.Location = New System.Drawing.Point(352, 237)
+        Me.BtnSetName.MaximumSize = New System.Drawing.Size(58, 62)
+        Me.BtnSetName.Name = "BtnSetName"
+        Me.BtnSetName.Size = New System.Drawing.Size(58, 62)
+        Me.BtnSetName.TabIndex = 9
+        Me.BtnSetName.Text = "Set Name"
+        Me.BtnSetName.TextImageRelation = System.Windows.Forms.TextImageRelation.ImageAboveText
+        Me.BtnSetName.UseVisualStyleBackColor = True
         '
         'lblInstructions
         '
@@ -124,7 +124,7 @@ Partial Class FrmTransmit
         Me.AutoScaleMode = System.Windows.Forms.AutoScaleMode.Font
         Me.ClientSize = New System.Drawing.Size(422, 455)
         Me.Controls.Add(Me.lblInstructions)
-        Me.Controls.Add(Me.FriendlyName1)
+        Me.Controls.Add(Me.BtnSetName)
         Me.Controls.Add(Me.BtnNotepad)
         Me.Controls.Add(Me.BtnInquire)
         Me.Controls.Add(Me.BtnTransmit)
@@ -150,6 +150,6 @@ Partial Class FrmTransmit
     Friend WithEvents BtnTransmit As System.Windows.Forms.Button
     Friend WithEvents BtnInquire As System.Windows.Forms.Button
     Friend WithEvents BtnNotepad As System.Windows.Forms.Button
-    Friend WithEvents FriendlyName1 As System.Windows.Forms.Button
+    Friend WithEvents BtnSetName As System.Windows.Forms.Button
     Friend WithEvents lblInstructions As System.Windows.Forms.Label
 End Class
