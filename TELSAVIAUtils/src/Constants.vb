@@ -9,10 +9,10 @@ Imports System.Security.Principal
 ''' </summary>
 Public NotInheritable Class Constants
     Private Shared _connString As String
-    Private Shared Property _userID As Integer
-    Private Shared Property _logId As Integer
-    Private Shared Property _extraDataID As Integer
-    Private Shared Property _oldExtraDataID As Integer
+    Private Shared _userID As Integer
+    Private Shared _logId As Integer
+    Private Shared _extraDataID As Integer
+    Private Shared _oldExtraDataID As Integer
 
     Public Shared Property ConnectionString() As String
         Get
