@@ -420,7 +420,7 @@ Public NotInheritable Class FrmTELSAVIA
         End If
     End Sub
 
-    Private Sub LblCaption_Click(sender As Object, e As EventArgs) Handles LblCaption.MouseDoubleClick
+    Private Sub LblCaption_MouseDoubleClick(sender As Object, e As EventArgs) Handles LblCaption.MouseDoubleClick
         Try
 
             Dim msg As String

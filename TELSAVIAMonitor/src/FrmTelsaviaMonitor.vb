@@ -301,16 +301,16 @@ Public NotInheritable Class FrmTelsaviaMonitor
     End Sub
 
     Protected Overrides Sub WndProc(ByRef m As Message)
-        Const WM_CUSTOM = &H8250L
-        Const WM_CUSTOM2 = &H87B0L
+        Const WM_LOCK = &H8250L
+        Const WM_UNLOCK = &H87B0L
         ' The first custom message repositions the open forms and shows the lock splash. The
         ' second closes the splash and restores the form positions.
-        If m.Msg = WM_CUSTOM Then
+        If m.Msg = WM_LOCK Then
             If _formLoop Is Nothing Then _formLoop = New LockScreenHelper.FormIterate(Name)
             maxSize = _formLoop.RepositionOpenForms()
             Invoke(New MethodInvoker(AddressOf LockExtra))
             Return
-        ElseIf m.Msg = WM_CUSTOM2 Then
+        ElseIf m.Msg = WM_UNLOCK Then
             If Not lockScreen Is Nothing Then
                 lockScreen.Close()
                 lockScreen.Dispose()

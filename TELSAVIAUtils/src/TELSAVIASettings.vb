@@ -10,14 +10,14 @@ Public NotInheritable Class TELSAVIASettings
     ''' -1 means the option ID for TELSAVIA_NumberOfDigits has not been found yet.
     ''' SetSettingToOptionsSchool caches it on the first lookup that returns a row.
     ''' </summary>
-    Dim _TELSAVIA_NumberOfDigits As Integer = -1
+    Dim _numberOfDigitsOptionID As Integer = -1
 
-    Public Property TELSAVIA_NumberOfDigits As Integer
+    Public Property NumberOfDigitsOptionID As Integer
         Get
-            Return _TELSAVIA_NumberOfDigits
+            Return _numberOfDigitsOptionID
         End Get
         Set(ByVal value As Integer)
-            _TELSAVIA_NumberOfDigits = value
+            _numberOfDigitsOptionID = value
         End Set
     End Property
     Public Event PropertyChanged(ByVal sender As Object, ByVal e As System.ComponentModel.PropertyChangedEventArgs) Implements System.ComponentModel.INotifyPropertyChanged.PropertyChanged
@@ -67,9 +67,9 @@ Public NotInheritable Class TELSAVIASettings
         End Set
     End Property
     Public Property TelsaviaEnabled As Boolean
-    Private Property _serialNumber As String
-    Private Property _numberOfCodes As String
-    Private Property _friendlyName As String = String.Empty
+    Private _serialNumber As String
+    Private _numberOfCodes As String
+    Private _friendlyName As String = String.Empty
     Public Property SchoolID As Integer
         Get
             Return _schoolID
@@ -455,7 +455,7 @@ Public NotInheritable Class TELSAVIASettings
         End Using
     End Sub
     Private Sub SetSettingToOptionsSchool()
-        If TELSAVIA_NumberOfDigits = -1 Then
+        If NumberOfDigitsOptionID = -1 Then
             'Bring and save default ID of TELSAVIA_NumberOfDigits
             Using Connection As New SqlDataAccessLayer
                 Connection.CreateConnection(ConnectionString, Nothing)
@@ -464,7 +464,7 @@ Public NotInheritable Class TELSAVIASettings
                 Using table As DataTable = Connection.ExecuteDataTable
                     If table IsNot Nothing Then
                         If table.Rows.Count > 0 Then
-                            TELSAVIA_NumberOfDigits = Integer.Parse(table.Rows(0)("OptionsDefaultID").ToString)
+                            NumberOfDigitsOptionID = Integer.Parse(table.Rows(0)("OptionsDefaultID").ToString)
                         End If
                     End If
                 End Using
@@ -473,12 +473,12 @@ Public NotInheritable Class TELSAVIASettings
 
         ' If no option row exists, the ID stays -1 and the school value is not written. The lookup
         ' is tried again on every save.
-        If TELSAVIA_NumberOfDigits <> -1 Then
+        If NumberOfDigitsOptionID <> -1 Then
             Using Connection As New SqlDataAccessLayer
                 Connection.CreateConnection(ConnectionString, Nothing)
                 Connection.Query = "G_OptionsSchool_BackDoorInsertUpdate"
                 Connection.AddParameter("@SchoolID", SchoolID)
-                Connection.AddParameter("@DefaultOptionID", TELSAVIA_NumberOfDigits)
+                Connection.AddParameter("@DefaultOptionID", NumberOfDigitsOptionID)
                 Connection.AddParameter("@Value", NumberOfDigits.ToString)
                 Connection.ExecuteNonQuery()
             End Using
