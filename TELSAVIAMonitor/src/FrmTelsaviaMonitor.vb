@@ -47,13 +47,13 @@ Public NotInheritable Class FrmTelsaviaMonitor
     Private Sub ReadCodesFile()
         _codesDictionary = New Dictionary(Of String, String)
         Dim lineCount As Integer
-        If File.Exists(My.Application.Info.DirectoryPath & "\codes.telsavia") Then
+        If File.Exists(My.Application.Info.DirectoryPath & Constants.FILE_NAME) Then
             UpdateStatus("Codes file found...")
             Try
                 Dim contents = String.Empty
                 Dim keyName = String.Empty
                 Dim valueName = String.Empty
-                Using sr As New StreamReader(My.Application.Info.DirectoryPath & "\codes.telsavia")
+                Using sr As New StreamReader(My.Application.Info.DirectoryPath & Constants.FILE_NAME)
                     While sr.EndOfStream = False
                         contents = sr.ReadLine
                         ' The first line may hold the file's creation date. If it does not parse
@@ -62,22 +62,22 @@ Public NotInheritable Class FrmTelsaviaMonitor
                             If IsDate(contents) Then
                                 UpdateStatus("Loading Codes file created on - " & contents)
                             Else
-                                If contents.Contains(Chr(30)) Then
-                                    keyName = contents.Substring(0, contents.IndexOf(CStr(Chr(30))))
+                                If contents.Contains(Constants.SEPERATOR) Then
+                                    keyName = contents.Substring(0, contents.IndexOf(Constants.SEPERATOR))
                                     valueName = contents.Substring(keyName.Length + 1, contents.Length - (keyName.Length + 1))
-                                    If valueName.Contains(Chr(30)) Then
+                                    If valueName.Contains(Constants.SEPERATOR) Then
                                         MessageBox.Show("True")
                                     End If
                                     _codesDictionary.Add(keyName, valueName)
                                 End If
                             End If
                         Else
-                            ' Splits at the first Chr(30): "12" & Chr(30) & "Door" gives key "12"
+                            ' Splits at the first separator: "12" & SEPERATOR & "Door" gives key "12"
                             ' and value "Door". Lines without the separator are skipped.
-                            If contents.Contains(Chr(30)) Then
-                                keyName = contents.Substring(0, contents.IndexOf(CStr(Chr(30))))
+                            If contents.Contains(Constants.SEPERATOR) Then
+                                keyName = contents.Substring(0, contents.IndexOf(Constants.SEPERATOR))
                                 valueName = contents.Substring(keyName.Length + 1, contents.Length - (keyName.Length + 1))
-                                If valueName.Contains(Chr(30)) Then
+                                If valueName.Contains(Constants.SEPERATOR) Then
                                     MessageBox.Show("True")
                                 End If
                                 ' A duplicate key makes Add throw. Loading stops there, and the

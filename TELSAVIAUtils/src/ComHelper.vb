@@ -50,27 +50,27 @@ Public NotInheritable Class ComHelper : Implements IDisposable
     ''' </summary>
     Public ReadOnly Property TcBuildDate() As String
         Get
-            Return Chr(27) & "V"
+            Return LeadingChr & "V"
         End Get
     End Property
     Public ReadOnly Property TcWriteSerialNumber() As String
         Get
-            Return Chr(27) & "W"
+            Return LeadingChr & "W"
         End Get
     End Property
     Public ReadOnly Property TcSerialNumber() As String
         Get
-            Return Chr(27) & "Y"
+            Return LeadingChr & "Y"
         End Get
     End Property
     Public ReadOnly Property TcModelIDNumber() As String
         Get
-            Return Chr(27) & "Z"
+            Return LeadingChr & "Z"
         End Get
     End Property
     Public ReadOnly Property TcNumberofCodes() As String
         Get
-            Return Chr(27) & "N"
+            Return LeadingChr & "N"
         End Get
     End Property
     Public ReadOnly Property TcBeepLong() As String
@@ -87,12 +87,12 @@ Public NotInheritable Class ComHelper : Implements IDisposable
     End Property
     Public ReadOnly Property TcCodeListStart() As String
         Get
-            Return Chr(27) + "UC"
+            Return LeadingChr & "UC"
         End Get
     End Property
     Public ReadOnly Property TcCodeListAppend() As String
         Get
-            Return Chr(27) + "UA"
+            Return LeadingChr & "UA"
         End Get
     End Property
 
@@ -108,7 +108,7 @@ Public NotInheritable Class ComHelper : Implements IDisposable
     End Property
     Public ReadOnly Property TcCodeDump() As String
         Get
-            Return Chr(27) & "D"
+            Return LeadingChr & "D"
         End Get
     End Property
     Public ReadOnly Property TcLengthCodeList() As String
