@@ -373,17 +373,17 @@ Public NotInheritable Class FrmTransmit
                         table = "TELSAVIA"
                     End If
                     Dim strCode As String = transmitList(i).Code.Trim()
-                    'ChrW(&H1E) <- Record separator, used in readout.
-                    kescodes.AppendLine($"{strCode}{ChrW(&H1E)}{name} - [{table}]")
+                    ' Record separator, used in readout.
+                    kescodes.AppendLine($"{strCode}{Constants.SEPERATOR}{name} - [{table}]")
                 Next
                 ' File.Delete throws on a read-only file, so the attributes are reset first. The
                 ' append write below then creates a fresh file.
-                If File.Exists(My.Application.Info.DirectoryPath & "\codes.telsavia") Then
-                    File.SetAttributes(My.Application.Info.DirectoryPath & "\codes.telsavia", FileAttributes.Normal)
-                    File.Delete(My.Application.Info.DirectoryPath & "\codes.telsavia")
+                If File.Exists(My.Application.Info.DirectoryPath & Constants.FILE_NAME) Then
+                    File.SetAttributes(My.Application.Info.DirectoryPath & Constants.FILE_NAME, FileAttributes.Normal)
+                    File.Delete(My.Application.Info.DirectoryPath & Constants.FILE_NAME)
                 End If
 
-                My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & "\codes.telsavia", kescodes.ToString, True)
+                My.Computer.FileSystem.WriteAllText(My.Application.Info.DirectoryPath & Constants.FILE_NAME, kescodes.ToString, True)
             End If
         Finally
             IncrementProgressBar()
@@ -776,7 +776,7 @@ Public NotInheritable Class FrmTransmit
                             Else
                                 database = "TELSAVIA"
                             End If
-                            UpdateStatus($"{ChrW(&H9)}{transmitList(i).Code} - {codeString} - [{database}]", True)
+                            UpdateStatus($"{vbTab}{transmitList(i).Code} - {codeString} - [{database}]", True)
                             'If we are at the interval count, transmit the beep.
                             If i = transmitList.Count - 1 OrElse
                                i Mod beepInterval = 0 Then
@@ -902,10 +902,10 @@ Public NotInheritable Class FrmTransmit
             dataLayer.AddParameter("@EventType", 0)
             dataLayer.AddParameter("@Component", 29)
             dataLayer.AddParameter("@EventDate", Today.Date)
-            dataLayer.AddParameter("@ZalnevelUserID", $"{Constants.UserId.ToString()}")
-            dataLayer.AddParameter("@Computer", $"{Environment.MachineName.ToString()}")
-            dataLayer.AddParameter("@EventMessage", $"{message}")
-            dataLayer.AddParameter("@SchoolID", $"{_settings.SchoolID.ToString()}")
+            dataLayer.AddParameter("@ZalnevelUserID", Constants.UserId.ToString())
+            dataLayer.AddParameter("@Computer", Environment.MachineName)
+            dataLayer.AddParameter("@EventMessage", message)
+            dataLayer.AddParameter("@SchoolID", _settings.SchoolID.ToString())
             Constants.LogId = dataLayer.ExecuteScalarInt()
         End Using
     End Sub
@@ -931,14 +931,14 @@ Public NotInheritable Class FrmTransmit
             dataLayer.Query = "G_ExtrasData_TELSAVIA_Transmit"
             dataLayer.AddParameter("@ExtraID", 160)
             dataLayer.AddParameter("@RecordType", 0)
-            dataLayer.AddParameter("@SchoolID", $"{_settings.SchoolID.ToString()}")
+            dataLayer.AddParameter("@SchoolID", _settings.SchoolID.ToString())
             dataLayer.AddParameter("@KeyValue", _settings.SerialNumber)
             ' The sentinel text is stored as an empty Data1, so an unconfigured name is never
             ' recorded as a name.
             If _settings.FriendlyName = "FriendlyName is Not Configured" Then
                 dataLayer.AddParameter("@Data1", "")
             Else
-                dataLayer.AddParameter("@Data1", $"{_settings.FriendlyName}")
+                dataLayer.AddParameter("@Data1", _settings.FriendlyName)
             End If
             dataLayer.AddParameter("@Data2", Constants.LogId)
             Constants.ExtraDataID = dataLayer.ExecuteScalarInt()
@@ -948,7 +948,7 @@ Public NotInheritable Class FrmTransmit
         Using dataLayer As New SqlDataAccessLayer()
             dataLayer.CreateConnection(Constants.ConnectionString, Nothing)
             dataLayer.Query = "G_ExtrasData_TELSAVIA_GetExtraDataID"
-            dataLayer.AddParameter("@SchoolID", $"{_settings.SchoolID.ToString()}")
+            dataLayer.AddParameter("@SchoolID", _settings.SchoolID.ToString())
             dataLayer.AddParameter("@KeyValue", _settings.SerialNumber)
             Constants.OldExtraDataID = dataLayer.ExecuteScalarInt()
         End Using
@@ -972,7 +972,7 @@ Public NotInheritable Class FrmTransmit
                     dataLayer.Query = "G_TELSAVIA_Transmitted_InsertRecord"
                     dataLayer.AddParameter("@ExtraDataID", $"{Constants.ExtraDataID}")
                     dataLayer.AddParameter("@RecordID", $"{item.ID}")
-                    dataLayer.AddParameter("@TELSAVIACode", $"{item.Code}")
+                    dataLayer.AddParameter("@TELSAVIACode", item.Code)
                     dataLayer.AddParameter("@RecordSource", $"{item.Table}")
                     dataLayer.ExecuteNonQuery()
                 End Using
@@ -989,7 +989,7 @@ Public NotInheritable Class FrmTransmit
             End If
 
             If Not _comHelp.IsTELSAVIAPortOpen AndAlso Not _comHelp.OpenTELSAVIAPort Then
-                MessageBox.Show($"Unable to open the Comport: {_comHelp.ComPort} {Environment.NewLine}Please Verify Connections from the Computer to the TELSAVIA.{Environment.NewLine}If Problems Persist Please contact Zalnevel Technical Support" & vbCrLf & "(800) 555-0100")
+                MessageBox.Show($"Unable to open the Comport: {_comHelp.ComPort} {Environment.NewLine}Please Verify Connections from the Computer to the TELSAVIA.{Environment.NewLine}If Problems Persist {Constants.TechSupport}")
                 ComHelper.WriteToLogFile($"Unable to open the Comport: {_comHelp.ComPort}")
                 Return
             End If
@@ -997,7 +997,7 @@ Public NotInheritable Class FrmTransmit
             ' Only "timedout" stops here. Any other reply, "failed" included, goes on to open the
             ' name dialog.
             If _settings.SerialNumber = "timedout" Then
-                MessageBox.Show($"Unable to communicate with the TELSAVIA on: {_comHelp.ComPort} {Environment.NewLine}Please Verify Connections from the Computer to the TELSAVIA.{Environment.NewLine}If Problems Persist Please contact Zalnevel Technical Support" & vbCrLf & "(800) 555-0100")
+                MessageBox.Show($"Unable to communicate with the TELSAVIA on: {_comHelp.ComPort} {Environment.NewLine}Please Verify Connections from the Computer to the TELSAVIA.{Environment.NewLine}If Problems Persist {Constants.TechSupport}")
                 ComHelper.WriteToLogFile($"Unable to communicate with the TELSAVIA: {_comHelp.ComPort}")
                 Return
             End If

@@ -585,7 +585,7 @@ Public NotInheritable Class TELSAVIASettings
             If Me.FriendlyName = "FriendlyName is Not Configured" Then
                 dataLayer.AddParameter("@Data1", "")
             Else
-                dataLayer.AddParameter("@Data1", $"{Me.FriendlyName}")
+                dataLayer.AddParameter("@Data1", Me.FriendlyName)
             End If
 
             returnValue = dataLayer.ExecuteScalarInt()
