@@ -3,8 +3,8 @@ Imports TELSAVIA
 Imports TELSAVIA.Utils
 
 ''' <summary>
-''' Jobs 6 and 7: the additional and restricted code forms on the grid stand-in, and the rules of
-''' their validation, duplicate check and saving.
+''' The additional and restricted code forms on the grid stand-in, and the rules of their
+''' validation, duplicate check and saving.
 ''' </summary>
 Public Class CodeFormTests
     ''' <summary>

@@ -4,8 +4,8 @@ Imports TELSAVIA
 Imports TELSAVIA.Utils
 
 ''' <summary>
-''' Jobs 5, 8, 9 and 12 against the keypad stand-in, and the rules of ComHelper and of the
-''' transmit's stops.
+''' Set Name, Inquire, Transmit and Notepad against the keypad stand-in, and the rules of
+''' ComHelper and of the transmit's stops.
 ''' </summary>
 Public Class KeypadTests
     Private Shared Function Status(f As FrmTransmit) As List(Of String)
@@ -86,7 +86,7 @@ Public Class KeypadTests
                            Assert.Contains("-- Number of Codes: 0", lines)
                            Ui.WaitUntil(Function() Paths.Has(keypad.Log, "W: OK") AndAlso Paths.Has(keypad.Log, "B: OK"), 5)
                            Assert.Equal(settings.SerialNumber, Ask(Chr(27) & "Y"))
-                           ' Job 12: Notepad writes the status lines beside the program and hands them to the desktop.
+                           ' Notepad writes the status lines beside the program and hands them to the desktop.
                            Dim output = Path.Combine(Paths.Bin, "output.txt")
                            File.Delete(output)
                            Try

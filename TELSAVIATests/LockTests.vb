@@ -2,7 +2,7 @@ Imports System.Reflection
 Imports TELSAVIA.Utils
 
 ''' <summary>
-''' Job 14: the host program's lock (&amp;H8250) and unlock (&amp;H87B0) window messages.
+''' The host program's lock (&amp;H8250) and unlock (&amp;H87B0) window messages.
 ''' </summary>
 Public Class LockTests
     ''' <summary>

@@ -5,8 +5,7 @@ Imports TELSAVIA.Utils
 Imports TELSAVIAMonitor
 
 ''' <summary>
-''' Jobs 10 and 15 to 17: the monitor as TELSAVIA starts it, and the rules of its keypad entries
-''' and codes file.
+''' The monitor as TELSAVIA starts it, and the rules of its keypad entries and codes file.
 ''' </summary>
 Public Class MonitorTests
     Private Shared Function Lines(monitor As FrmTelsaviaMonitor) As List(Of String)
@@ -100,7 +99,7 @@ Public Class MonitorTests
                        Ui.WaitUntil(Function() Lines(monitor).Contains("1111 - Maria Lopez - [Zalnevel]"))
                        keypad.Type("9999")
                        Ui.WaitUntil(Function() Lines(monitor).Contains("9999 - Invalid Code Entered"))
-                       ' Job 12: Notepad writes the lines beside the program and hands them to the desktop.
+                       ' Notepad writes the lines beside the program and hands them to the desktop.
                        Dim written = Path.Combine(Paths.Bin, "monitor.txt")
                        File.Delete(written)
                        Try

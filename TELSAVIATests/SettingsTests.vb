@@ -2,7 +2,7 @@ Imports TELSAVIA
 Imports TELSAVIA.Utils
 
 ''' <summary>
-''' Jobs 2 to 4 (enabled flag, transmit options, Options) and the settings rules they rest on.
+''' The enabled flag, the transmit options, the Options dialog and the settings rules they rest on.
 ''' </summary>
 Public Class SettingsTests
     <Fact>

@@ -2,7 +2,7 @@ Imports TELSAVIA
 Imports TELSAVIA.Utils
 
 ''' <summary>
-''' Job 1: TELSAVIA's start and load.
+''' TELSAVIA's start and load.
 ''' </summary>
 Public Class StartTests
     <Fact>

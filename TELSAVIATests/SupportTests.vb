@@ -3,7 +3,7 @@ Imports TELSAVIA
 Imports TELSAVIA.Utils
 
 ''' <summary>
-''' Job 11: the support switches on the caption, double-clicked with Ctrl or Alt held (by xdotool,
+''' The support switches on the caption, double-clicked with Ctrl or Alt held (by xdotool,
 ''' as a user's mouse and keyboard would under Xvfb).
 ''' </summary>
 Public Class SupportTests

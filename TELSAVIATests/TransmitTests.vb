@@ -3,7 +3,7 @@ Imports TELSAVIA
 Imports TELSAVIA.Utils
 
 ''' <summary>
-''' Job 9: the transmit from the main form, and the stops it makes before anything is sent.
+''' The transmit from the main form, and the stops it makes before anything is sent.
 ''' </summary>
 Public Class TransmitTests
     ''' <summary>
