@@ -505,7 +505,7 @@ Public NotInheritable Class FrmTELSAVIA
         End If
         isLocked = True
         ' Pads the size returned by RepositionOpenForms. For example, 400x300 becomes 550x340.
-        maxSize.Width += 150 'adjust your postion here
+        maxSize.Width += 150 'adjust your position here
         maxSize.Height += 40
         lockScreen = New LockScreenHelper.LockSplash(Me, maxSize)
         lockScreen.ShowDialog(Me)

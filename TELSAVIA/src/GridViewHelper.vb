@@ -78,7 +78,7 @@ Public NotInheritable Class GridViewHelper
 
     ''' <summary>
     ''' Configures the current XtraGrid to the standard TELSAVIA look and feel. Using default setting values set at design time will not be adequate
-    ''' to maintain consistancy across the application.
+    ''' to maintain consistency across the application.
     ''' </summary>
     ''' <param name="view">Current instance of XtraGrid to adjust</param>
     ''' <remarks>You don't have to call this method unless you manually create a detail view.</remarks>
@@ -150,7 +150,7 @@ Public NotInheritable Class GridViewHelper
             End If
         Next
         If usingSpinEdit Then
-            ' Spin Edit controls don't show down arrow button (used to activate editor), so we have to enable instanit editing mode.
+            ' Spin Edit controls don't show down arrow button (used to activate editor), so we have to enable instant editing mode.
             view.OptionsBehavior.EditorShowMode = EditorShowMode.MouseUp
         End If
     End Sub

@@ -435,7 +435,6 @@ Public NotInheritable Class ComHelper : Implements IDisposable
         ' Although Static keeps it between calls, it is reset to Now before each wait loop.
         Static startTime As Date
         Dim checkTime As Date
-        Dim endTime As Date
         Dim delay As Boolean
         Dim timeOutSeconds As Integer = GetTimeOut()
         WriteToLogFile("---- TransmitToTELSAVIA ----")

@@ -274,10 +274,10 @@ Public NotInheritable Class TELSAVIASettings
             dataLayer.ExecuteNonQuery()
         End Using
         'save to option school
-        'Need to treat the NumberOfDigits diffrent, as it dtiermine what number of keypad
+        'Need to treat the NumberOfDigits differently, as it determines the keypad's code length
         SetSettingToOptionsSchool()
         SaveSettingOriginalValues()
-        'set cloabal NumDigit
+        'set the global NumDigits
         NumDigits = NumberOfDigits + 2
     End Sub
     Public Sub SaveMain()
