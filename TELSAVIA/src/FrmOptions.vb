@@ -8,7 +8,7 @@ Public NotInheritable Class FrmOptions
     Private _comHelper As ComHelper
     Private _originalNums As Integer
 
-    Private Sub Button1_Click(sender As Object, e As EventArgs) Handles BtnExit.Click
+    Private Sub BtnExit_Click(sender As Object, e As EventArgs) Handles BtnExit.Click
         Close()
     End Sub
 
@@ -195,7 +195,7 @@ Public NotInheritable Class FrmOptions
         TELSAVIASettings.NumDigits = _settings.NumberOfDigits + 2
     End Sub
 
-    Private Sub FriendlyName2_Click(sender As Object, e As EventArgs) Handles BtnSetName.Click
+    Private Sub BtnSetName_Click(sender As Object, e As EventArgs) Handles BtnSetName.Click
         Try
             ' "None Selected" contains no "COM", so it counts as no port.
             If Not _settings.SerialPort.Contains("COM") Then

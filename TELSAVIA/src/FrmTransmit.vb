@@ -979,7 +979,7 @@ Public NotInheritable Class FrmTransmit
             End If
         Next
     End Sub
-    Private Sub FriendlyName1_Click(sender As Object, e As EventArgs) Handles BtnSetName.Click
+    Private Sub BtnSetName_Click(sender As Object, e As EventArgs) Handles BtnSetName.Click
         Try
             LstStatus.Items.Clear()
             If Not _comHelp.OpenTELSAVIAPort Then
